@@ -1,0 +1,180 @@
+Namespace Configuration
+    ''' <summary>
+    ''' The single list that every setting comes from. Config loads, saves and groups these entries
+    ''' in this order.
+    ''' </summary>
+    Module SettingsDefinitionsModule
+        Public SettingsDefinitions As Setting() = {
+            New Setting("BaseRomPath",
+                        Setting.SettingTypes.BaseRomPath,
+                        "Base ROM",
+                        "Path to the default base Super Metroid ROM",
+                        "General",
+                        ""
+                        ),
+            New Setting("ProjectsFolderPath",
+                        Setting.SettingTypes.FolderPath,
+                        "Projects Folder",
+                        "Path to the default folder for SMME projects",
+                        "General",
+                        "%USERPROFILE%\My SMME Projects"
+                        ),
+            New Setting("Author",
+                        Setting.SettingTypes.String,
+                        "Default Author",
+                        "Default name of ROM hack author",
+                        "General",
+                        ""
+                        ),
+            New Setting("SpcPlayerPath",
+                        Setting.SettingTypes.ExePath,
+                        "SPC Player Path",
+                        "Path to SPC Player Executable",
+                        "General",
+                        ""
+                        ),
+            New Setting("CheckForUpdates",
+                        Setting.SettingTypes.Boolean,
+                        "Auto Check For Updates",
+                        "Automatically checks for updates to SMME when launching",
+                        "General",
+                        False
+                        ),
+            New Setting("PatternOverlap",
+                        Setting.SettingTypes.Boolean,
+                        "Allow Overlap",
+                        "Allows overlapping notes/events while editing",
+                        "Pattern",
+                        True
+                        ),
+            New Setting("ImportDeleteUnused",
+                        Setting.SettingTypes.Boolean,
+                        "Delete Unused Items",
+                        "Don't add unused items to new projects",
+                        "Import",
+                        True
+                        ),
+            New Setting("ExportAlignment",
+                        Setting.SettingTypes.DropDown,
+                        "Alignment",
+                        "How to align collections in ROM",
+                        "Export",
+                        "Default",
+                        "Default|0|Automatic|1|Automatic (No Compression)|2|Preserve|3|Modified Only|4|Compact|5"
+                        ),
+            New Setting("ExportSkip",
+                        Setting.SettingTypes.DropDown,
+                        "Skip",
+                        "Which collections to skip",
+                        "Export",
+                        "Default",
+                        "Default|0|None|1|Common|2|Common & Title|3"
+                        ),
+            New Setting("ExportAsync",
+                        Setting.SettingTypes.Boolean,
+                        "Asynchronous",
+                        "Export asynchronously",
+                        "Export",
+                        True
+                        ),
+            New Setting("ExportSkipLengthChecks",
+                        Setting.SettingTypes.Boolean,
+                        "Skip Length Checks",
+                        "Skips checking NSPC block lengths",
+                        "Export",
+                        False
+                        ),
+            New Setting("ExportSupressWarnings",
+                        Setting.SettingTypes.Boolean,
+                        "Supress Warnings",
+                        "Suppresses warnings of potential issues with the project",
+                        "Export",
+                        False
+                        ),
+            New Setting("ExportPadding",
+                        Setting.SettingTypes.Boolean,
+                        "Pad Unused Space",
+                        "Fills unused bytes with 0xFF",
+                        "Export",
+                        True
+                        ),
+            New Setting("ExportAutoEvents",
+                        Setting.SettingTypes.Boolean,
+                        "Auto Add Events",
+                        "Automatically adds important events when exporting",
+                        "Export",
+                        True
+                        ),
+            New Setting("SnapMode",
+                        Setting.SettingTypes.Integer,
+                        "",
+                        "",
+                        "HIDDEN",
+                        4
+                        ),
+            New Setting("SnapOn",
+                        Setting.SettingTypes.Boolean,
+                        "",
+                        "",
+                        "HIDDEN",
+                        True
+                        ),
+            New Setting("LastFolder_ROMs",
+                        Setting.SettingTypes.FolderPath,
+                        "",
+                        "",
+                        "HIDDEN",
+                        "%USERPROFILE%"
+                        ),
+            New Setting("LastFolder_Projects",
+                        Setting.SettingTypes.FolderPath,
+                        "",
+                        "",
+                        "HIDDEN",
+                        "%USERPROFILE%\My SMME Projects"
+                        ),
+            New Setting("LastFolder_SoundFiles",
+                        Setting.SettingTypes.FolderPath,
+                        "",
+                        "",
+                        "HIDDEN",
+                        "%USERPROFILE%"
+                        ),
+            New Setting("LastFolder_SPCFiles",
+                        Setting.SettingTypes.FolderPath,
+                        "",
+                        "",
+                        "HIDDEN",
+                        "%USERPROFILE%"
+                        ),
+            New Setting("LastFolder_Export",
+                        Setting.SettingTypes.FolderPath,
+                        "",
+                        "",
+                        "HIDDEN",
+                        "%USERPROFILE%"
+                        ),
+            New Setting("LastProjectItem",
+                        Setting.SettingTypes.String,
+                        "",
+                        "",
+                        "HIDDEN",
+                        ""
+                        ),
+            New Setting("LastEventView",
+                        Setting.SettingTypes.Integer,
+                        "",
+                        "",
+                        "HIDDEN",
+                        0
+                        ),
+            New Setting("FormSize",
+                        Setting.SettingTypes.String,
+                        "",
+                        "String comma delimted numbers. First: 0=default,1=maximized,2=normal / Rest: if maximized, screen number. if normal, X,Y,width,height",
+                        "HIDDEN",
+                        "0"
+                        )
+        }
+    End Module
+End Namespace

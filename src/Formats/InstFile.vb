@@ -1,0 +1,8 @@
+Namespace Formats
+''' <summary>
+''' Declares no members.
+''' </summary>
+Public Class InstFile
+
+End Class
+End Namespace

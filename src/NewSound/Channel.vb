@@ -1,0 +1,4 @@
+Namespace NewSound
+Public Class Channel
+End Class
+End Namespace

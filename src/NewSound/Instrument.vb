@@ -1,0 +1,5 @@
+Namespace NewSound
+Public Class Instrument
+
+End Class
+End Namespace

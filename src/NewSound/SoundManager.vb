@@ -1,0 +1,4 @@
+Namespace NewSound
+Public Class SoundManager
+End Class
+End Namespace
