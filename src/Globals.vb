@@ -55,13 +55,13 @@ Public Module Globals
     Public Property Settings(ByVal Key As String) As Object
         Get
             If GlobalConfig IsNot Nothing Then
-                Return GlobalConfig.Item(Key)
+                Return GlobalConfig.Setting(Key)
             Else
                 Return Nothing
             End If
         End Get
         Set(value As Object)
-            If GlobalConfig IsNot Nothing Then GlobalConfig.Item(Key) = value
+            If GlobalConfig IsNot Nothing Then GlobalConfig.Setting(Key) = value
         End Set
     End Property
 
@@ -113,7 +113,7 @@ Public Module Globals
 
     ''' <summary>Property: Return the project of the main SMME form</summary>
     ''' 
-    <Obsolete("Unused")> Public ReadOnly Property CurrentProject As Project.Root
+    <Obsolete("Unused")> Public ReadOnly Property CurrentProject As Project.Project
         Get
             Try
                 Return MainSmmeForm.Project
@@ -394,6 +394,7 @@ Public Module Globals
         dict = NewDict
     End Sub
 
+    <Extension()> _
     Public Function AddUnique(ByRef obj As IList, ByVal value As Object) As Integer
         ' Returns -1 when value is already present, otherwise the index IList.Add reports.
         If obj.Contains(value) Then
@@ -413,6 +414,7 @@ Public Module Globals
     End Function
 
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
+    <Extension()> _
     Public Function GetLowestAbove(ByRef obj As List(Of UShort), ByVal BaseValue As UShort) As UShort?
         Dim HasValue As Boolean = False
         Dim lowest As UShort = UShort.MaxValue
@@ -1326,7 +1328,6 @@ Public Module Globals
 
 #Region "System.Windows.Forms.Control"
 
-    <Extension()> _
     Public Function GetHostForm(obj As System.Windows.Forms.Control) As Form
         Dim Current As System.Windows.Forms.Control = obj
         Do
@@ -1369,7 +1370,7 @@ Public Module Globals
         ' When a project is open its TranslatePath is applied first. Without one, the path is used
         ' as given.
         If MainSmmeForm IsNot Nothing AndAlso MainSmmeForm.Project IsNot Nothing Then
-            TranslatedPath = MainSmmeForm.Project.TranslatePath(Path)
+            TranslatedPath = UnescapeFullItemPath(Path, MainSmmeForm.Project)
         Else
             TranslatedPath = Path
         End If
@@ -1392,7 +1393,7 @@ Public Module Globals
     Public Function SelectNodePath(obj As System.Windows.Forms.TreeView, Path As String) As Boolean
         Dim TranslatedPath As String
         If MainSmmeForm IsNot Nothing AndAlso MainSmmeForm.Project IsNot Nothing Then
-            TranslatedPath = MainSmmeForm.Project.TranslatePath(Path)
+            TranslatedPath = UnescapeFullItemPath(Path, MainSmmeForm.Project)
         Else
             TranslatedPath = Path
         End If
@@ -1433,7 +1434,6 @@ Public Module Globals
 
 #Region "Clean Up"
 
-    <Extension()> _
     Public Sub TryDispose(ByRef obj As IDisposable)
         If obj IsNot Nothing Then
             Try
@@ -1563,7 +1563,6 @@ Public Module Globals
         End If
     End Function
 
-    <System.Runtime.CompilerServices.Extension()> _
     Public Function IsObjectExactType(Of T)(obj As Object) As Boolean
         If obj Is Nothing Then
             ' GetType(T) is never Nothing, so a null obj always returns False.
@@ -1573,7 +1572,6 @@ Public Module Globals
         End If
     End Function
 
-    <System.Runtime.CompilerServices.Extension()> _
     Public Function IsObjectExactTypeOrInheritedFromType(Of T)(obj As Object) As Boolean
         ' TypeOf Nothing is False, so a null obj returns False.
         Return TypeOf obj Is T
@@ -1933,6 +1931,7 @@ Public Module Globals
         If value > obj Then obj = value
     End Sub
 
+    <Extension()> _
     Public Function GetNextValue(ByVal List As Generic.List(Of UInt16), ByVal BaseValue As UInt16) As UInt16
         ' Returns the first larger value in list order, not the smallest. It gives the next value
         ' only when the list is sorted ascending. It loops over a copy, so the list may change
@@ -2065,7 +2064,7 @@ Public Module Globals
             Case 3 : Return ModKeyStates.CtrlShift
             Case 4 : Return ModKeyStates.Alt
             Case 5 : Return ModKeyStates.CtrlAlt
-            Case 6 : Return ModKeyStates.CtrlShift
+            Case 6 : Return ModKeyStates.ShiftAlt
             Case 7 : Return ModKeyStates.CtrlShiftAlt
             Case Else : Return ModKeyStates.Invalid
         End Select

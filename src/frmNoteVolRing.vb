@@ -108,7 +108,7 @@ Public Class frmNoteVolRing
         _ShowGrid = True
         ' This must run before LoadValues, because the value setters index these arrays.
         SetControlArrays()
-        LoadValues(NSPC.Globals.DefaultNoteVolumeTable, NSPC.Globals.DefaultNoteRingTable)
+        LoadValues(NSPC.NspcGlobals.DefaultNoteVolumeTable, NSPC.NspcGlobals.DefaultNoteRingTable)
     End Sub
 
     Private Sub SetControlArrays()

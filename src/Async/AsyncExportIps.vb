@@ -1,5 +1,5 @@
 Imports SMME.NSPC
-Imports SMME.Project.d
+Imports SMME.Project.Project
 Imports SMME.Formats
 
 Namespace Async
@@ -15,7 +15,7 @@ Public Class AsyncExportIps
 
     Private Property IpsPath() As String
     Private Property Options() As ExportOptions
-    Private Property ProjectObject() As Project.d
+    Private Property ProjectObject() As Project.Project
     Public Property IpsFile() As IpsFile
 
     Public Overrides ReadOnly Property PercentComplete() As Double
@@ -32,10 +32,10 @@ Public Class AsyncExportIps
 #End Region
 
 #Region "Constructors"
-    Public Sub New(ByVal IpsPath As String, ByVal ProjectObject As Project.d)
+    Public Sub New(ByVal IpsPath As String, ByVal ProjectObject As Project.Project)
         Me.New(IpsPath, ProjectObject, ExportOptions.FromConfig)
     End Sub
-    Public Sub New(ByVal IpsPath As String, ByVal ProjectObject As Project.d, ByVal Options As ExportOptions)
+    Public Sub New(ByVal IpsPath As String, ByVal ProjectObject As Project.Project, ByVal Options As ExportOptions)
         Me.IpsPath = IpsPath
         Me.Options = Options
         Me.ProjectObject = ProjectObject
@@ -46,8 +46,8 @@ Public Class AsyncExportIps
 
     Protected Overrides Sub StartWork()
         'Gather Deltas
-        Dim ExportDeltas() As NspcExport.Delta = ProjectObject.ToExportDeltas(Project.d.GetCurrentExportOptions(), _
-            AddressOf StatusCallback, AddressOf SubStatusCallback)
+        Dim ExportDeltas() As NspcExport.Delta = ProjectObject.ToExportDeltas(Project.Project.GetCurrentExportOptions(), _
+            StatusCallback, SubStatusCallback)
         ' Nothing means delta creation failed, so the job stops before any patch file is written.
         If ExportDeltas Is Nothing Then
             Throw New Exceptions.WorkFailedException("Failed to create deltas for export")

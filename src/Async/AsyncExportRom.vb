@@ -1,5 +1,5 @@
 Imports SMME.NSPC
-Imports SMME.Project.d
+Imports SMME.Project.Project
 Imports System.IO
 Imports SMME.NSPC.NspcExport
 
@@ -16,7 +16,7 @@ Public Class AsyncExportRom
 
     Private Property RomPath() As String
     Private Property Options() As ExportOptions
-    Private Property ProjectObject() As Project.d
+    Private Property ProjectObject() As Project.Project
 
     Public Overrides ReadOnly Property PercentComplete() As Double
         Get
@@ -32,10 +32,10 @@ Public Class AsyncExportRom
 #End Region
 
 #Region "Constructors"
-    Public Sub New(ByVal RomPath As String, ByVal ProjectObject As Project.d)
+    Public Sub New(ByVal RomPath As String, ByVal ProjectObject As Project.Project)
         Me.New(RomPath, ProjectObject, ExportOptions.FromConfig)
     End Sub
-    Public Sub New(ByVal RomPath As String, ByVal ProjectObject As Project.d, ByVal Options As ExportOptions)
+    Public Sub New(ByVal RomPath As String, ByVal ProjectObject As Project.Project, ByVal Options As ExportOptions)
         Me.RomPath = RomPath
         Me.Options = Options
         Me.ProjectObject = ProjectObject
@@ -48,7 +48,7 @@ Public Class AsyncExportRom
 
         'Gather Deltas
         Dim ExportDeltas() As NspcExport.Delta = ProjectObject.ToExportDeltas(Options, _
-            AddressOf StatusCallback, AddressOf SubStatusCallback)
+            StatusCallback, SubStatusCallback)
         ' Checked before the copy, so a failed delta build leaves RomPath untouched.
         If ExportDeltas Is Nothing Then
             Throw New Exceptions.WorkFailedException("Failed to create deltas for export")

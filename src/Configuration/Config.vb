@@ -389,20 +389,20 @@ Namespace Configuration
         Public Sub Load()
             Values.Clear()
 
-            For Each Setting In Definitions
-                Dim Value = RegKey.GetValue(Setting.Key)
+            For Each Def In Definitions
+                Dim Value = RegKey.GetValue(Def.Key)
 
                 ' A value that is missing from the registry falls back to the definition's
                 ' default.
                 If Value Is Nothing Then
-                    Value = Setting.DefaultValue
-                ElseIf Setting.Type = Configuration.Setting.SettingTypes.Boolean Then
+                    Value = Def.DefaultValue
+                ElseIf Def.Type = Configuration.Setting.SettingTypes.Boolean Then
                     Value = Boolean.Parse(Value)
                 End If
 
                 ' This goes through the indexer so the Integer coercion applies to registry values
                 ' too.
-                Me.Setting(Setting.Key) = Value
+                Me.Setting(Def.Key) = Value
             Next
             IsLoaded = True
         End Sub

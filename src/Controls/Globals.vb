@@ -2,7 +2,7 @@ Imports System.Drawing
 
 Namespace Controls
 <HideModuleName()> _
-Public Module Globals
+Public Module ControlsGlobals
     Private NoteNames() As String = {"C", "C♯", "D", "D♯", "E", "F", "F♯", "G", "G♯", "A", "A♯", "B"}
 
     Public Sub InitGlobals()

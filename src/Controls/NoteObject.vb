@@ -265,8 +265,8 @@ Namespace Controls
         End Sub
 
         Private Sub ClearAllNoteProperties()
-            For Each item In InnerList
-                item.IsSelected = False
+            For Each NoteObj In InnerList
+                NoteObj.IsSelected = False
             Next
         End Sub
 
@@ -297,14 +297,14 @@ Namespace Controls
                 MaxNoteValue = Integer.MinValue
                 MinLength = Integer.MaxValue
 
-                For Each item In InnerList
-                    If item Is Nothing Then Continue For
+                For Each NoteObj In InnerList
+                    If NoteObj Is Nothing Then Continue For
 
-                    If item.Tick < MinTicks Then MinTicks = item.Tick
-                    If item.Tick + item.Length > MaxTicks Then MaxTicks = item.Tick + item.Length
-                    If item.NoteValue < MinNoteValue Then MinNoteValue = item.NoteValue
-                    If item.NoteValue > MaxNoteValue Then MaxNoteValue = item.NoteValue
-                    If item.Length < MinLength Then MinLength = item.Length
+                    If NoteObj.Tick < MinTicks Then MinTicks = NoteObj.Tick
+                    If NoteObj.Tick + NoteObj.Length > MaxTicks Then MaxTicks = NoteObj.Tick + NoteObj.Length
+                    If NoteObj.NoteValue < MinNoteValue Then MinNoteValue = NoteObj.NoteValue
+                    If NoteObj.NoteValue > MaxNoteValue Then MaxNoteValue = NoteObj.NoteValue
+                    If NoteObj.Length < MinLength Then MinLength = NoteObj.Length
                 Next
 
                 ' Sentinels can survive only when every entry is Nothing. That case is then

@@ -21,7 +21,7 @@ Namespace Controls
             End Set
         End Property
         <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
-        Public ReadOnly Property ActiveItem As Project.ProjectItem
+        Public ReadOnly Property ActiveItem As Project.ProjectItem Implements Interfaces.IProjectItemView.ActiveItem
             Get
                 Return ProjectCollection
             End Get
@@ -40,7 +40,7 @@ Namespace Controls
         ''' <summary>
         ''' Only stores the collection; nothing is redrawn here.
         ''' </summary>
-        Public Sub LoadCollection(ByVal Collection As SMME.Project.Collection) Implements Interfaces.IProjectItemView.LoadCollection
+        Public Sub LoadCollection(ByVal Collection As SMME.Project.Collection)
             Me.ProjectCollection = Collection
         End Sub
 
@@ -48,7 +48,7 @@ Namespace Controls
         ''' Assigning Nothing to the WithEvents field also removes any Handles subscriptions to the
         ''' previous collection.
         ''' </summary>
-        Public Sub Reset() Implements Interfaces.IProjectItemView.Reset
+        Public Sub Reset()
             Me.ProjectCollection = Nothing
         End Sub
 

@@ -175,16 +175,16 @@ Partial Public Class ctlPatternView
             With GlobalConfig
                 ' The old menu item is looked up before the new value is stored, so it can be
                 ' unchecked. Otherwise two snap items would stay checked.
-                If Diff(.Item("SnapMode"), value) Then
+                If Diff(.Setting("SnapMode"), value) Then
                     'Do we already have a snap mode?
-                    Dim item As ToolStripMenuItem = SnapModeToMenuItem(CInt(.Item("SnapMode")))
+                    Dim item As ToolStripMenuItem = SnapModeToMenuItem(CInt(.Setting("SnapMode")))
                     If item IsNot Nothing Then item.Checked = False 'Uncheck it
 
-                    .Item("SnapMode") = value
+                    .Setting("SnapMode") = value
                     Me.btnTsSnap.Enabled = True 'Enable the toolbar snap toggle button
 
                     'Toggle the new menu item
-                    item = SnapModeToMenuItem(CInt(.Item("SnapMode")))
+                    item = SnapModeToMenuItem(CInt(.Setting("SnapMode")))
                     If item IsNot Nothing Then item.Checked = True
 
                 End If
@@ -193,7 +193,7 @@ Partial Public Class ctlPatternView
                 If SnapOn = False Then
                     SnapOn = True
                 Else
-                    Me.btnTsSnap.Image = SnapModeToButtonImage(CInt(.Item("SnapMode")))
+                    Me.btnTsSnap.Image = SnapModeToButtonImage(CInt(.Setting("SnapMode")))
                 End If
             End With
 
@@ -209,13 +209,13 @@ Partial Public Class ctlPatternView
         Set(value As Boolean)
             With GlobalConfig
                 ' The toolbar image and config are only touched when the value actually changes.
-                If Diff(.Item("SnapOn"), value) Then
+                If Diff(.Setting("SnapOn"), value) Then
                     If value = True Then
                         Me.btnTsSnap.Image = SnapModeToButtonImage(SnapMode)
                     Else
                         Me.btnTsSnap.Image = Global.SMME.Resources.Global_Resources.TB_SnapToNone
                     End If
-                    .Item("SnapOn") = value
+                    .Setting("SnapOn") = value
                 End If
             End With
         End Set
@@ -363,8 +363,8 @@ Partial Public Class ctlPatternView
         With GlobalConfig
             ' Both values are copied into locals before either property is assigned, because the
             ' SnapMode setter writes SnapOn back into GlobalConfig.
-            Dim SnapMode As SnapModes = CInt(.Item("SnapMode"))
-            Dim SnapOn As Boolean = CBool(.Item("SnapOn"))
+            Dim SnapMode As SnapModes = CInt(.Setting("SnapMode"))
+            Dim SnapOn As Boolean = CBool(.Setting("SnapOn"))
 
             ' The SnapMode setter always turns snapping on, so SnapOn has to be assigned after it.
             ' This restores the saved flag. For example, a saved SnapOn of False ends up False

@@ -489,9 +489,9 @@ Namespace Controls
             If ForceNoSnapping Then
                 ' CByte throws OverflowException for lengths outside 0 to 255. That includes
                 ' LastEventLength when it is used as the default.
-                [Event] = New EventObject(ProjectPattern, EventType, location, CByte(Length), Me.CurrentChannel)
+                [Event] = New EventObject(ProjectPattern, location, CByte(Length), EventType, Me.CurrentChannel, Nothing)
             Else
-                [Event] = New EventObject(ProjectPattern, EventType, Me.GetSnappedValue(location), CByte(Length), Me.CurrentChannel)
+                [Event] = New EventObject(ProjectPattern, Me.GetSnappedValue(location), CByte(Length), EventType, Me.CurrentChannel, Nothing)
             End If
 
             Me.AddEventObject([Event])
@@ -718,7 +718,7 @@ Namespace Controls
             Dim px As Integer = pl.X
             Dim py As Integer = pl.Y
 
-            Dim note As String = Globals.GetNoteName(Me.ClientYToNoteValue(py))
+            Dim note As String = ControlsGlobals.GetNoteName(Me.ClientYToNoteValue(py))
             Dim beat As String
             Dim start As String
             Dim length As String
@@ -747,7 +747,7 @@ Namespace Controls
         End Sub
 
         Private Sub NoteLabelStatus()
-            Globals.StatusBar(Globals.GetNoteName(Me.ClientYToNoteValue(Me.PointToClient(MousePosition).Y)))
+            Globals.StatusBar(ControlsGlobals.GetNoteName(Me.ClientYToNoteValue(Me.PointToClient(MousePosition).Y)))
         End Sub
 
         Private Sub TimebarStatus()
@@ -769,7 +769,7 @@ Namespace Controls
         ''' order to fit.</returns>
         ''' <remarks></remarks>
         Private Function FindNoteFit(ByVal TargetStartTick As UInt16, ByVal NoteLength As UInt16) As Integer
-            If Globals.GlobalConfig.Item("PatternOverlap") Then
+            If Globals.GlobalConfig.Setting("PatternOverlap") Then
                 Return TargetStartTick
             Else
                 Dim ln, rn As Integer
@@ -872,7 +872,7 @@ Namespace Controls
         ''' of the starting tick, and will return the closest to it.</summary>
         ''' <remarks></remarks>
         Private Function FindEventFit(ByVal TargetStartTick As UInt16, ByVal EventLength As UInt16) As Integer
-            If Globals.GlobalConfig.Item("PatternOverlap") Then
+            If Globals.GlobalConfig.Setting("PatternOverlap") Then
                 Return TargetStartTick
             Else
                 Dim ln, rn As Integer

@@ -616,7 +616,6 @@ Namespace Controls
         ''' Each instrument row is 20px. Event rectangles sit 4px below the row top and are 16px
         ''' tall.
         ''' </summary>
-        Private Const EventRowHeight_Instrument As Integer = 20
 
         ''' <summary>
         ''' Shared by every instance of the control. Built on first read: bottom-aligned, single

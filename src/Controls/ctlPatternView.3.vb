@@ -12,7 +12,6 @@ Namespace Controls
         ''' <summary>
         ''' Row pitch for the legacy lane labels and the instrument box height used in UiLength.
         ''' </summary>
-        Public Const EventRowHeight As Integer = 14
 
 #End Region
 

@@ -7,7 +7,6 @@ Namespace Controls
         Inherits Control
         Implements IProjectItemView, IKeyProcessor
 
-        Const EventRowHeight_Instrument As Integer = 20
 
 #Region "Event View - Note Volume page"
         Private Sub DoPaint_EventView_NoteVolume(ByVal g As System.Drawing.Graphics)

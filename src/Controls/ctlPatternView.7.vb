@@ -200,7 +200,7 @@ Namespace Controls
             Return ZoomLevels(ZoomLevels.Length - 1)
         End Function
 
-        Public Sub RefreshItemData()
+        Public Sub RefreshItemData() Implements Interfaces.IProjectItemView.RefreshItemData
             ' The pattern is held before Reset so the reload uses the pattern that was shown
             ' before re-initialization.
             Dim tmpPattern As Pattern = ProjectPattern
@@ -390,12 +390,12 @@ Namespace Controls
                                       Handles Me.KeyDown
             OnKeyDown(sender, e)
         End Sub
-        Public Sub NotifyKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Implements Interfaces.IKeyProcessor.OnKeyDown
+        Public Sub NotifyKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Implements Interfaces.IKeyProcessor.OnKeyDown, Interfaces.IProjectItemView.NotifyKeyDown
             ' KeyEventArgs.KeyValue holds only the key code, so the new args carry no Shift, Ctrl
             ' or Alt flags, and setting Handled on them does not change the caller's e.
             OnNotifyKeyDown(sender, New KeyEventArgs(e.KeyValue))
         End Sub
-        Public Sub NotifyKeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Implements Interfaces.IKeyProcessor.OnKeyUp
+        Public Sub NotifyKeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Implements Interfaces.IKeyProcessor.OnKeyUp, Interfaces.IProjectItemView.NotifyKeyUp
             OnNotifyKeyUp(sender, New KeyEventArgs(e.KeyValue))
         End Sub
         '''<summary>
@@ -652,7 +652,7 @@ Namespace Controls
 #Region "Dirty Tracking"
         <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
         <Browsable(False)>
-        Public Property Dirty As Boolean Implements Interfaces.IProjectItemView.Dirty
+        Public Property Dirty As Boolean
             Get
                 Return _Dirty
             End Get
@@ -670,7 +670,7 @@ Namespace Controls
 
 #Region "File Save Methods"
         <Obsolete("Not used. remove obsolete when used.")>
-        Public Function PromptToSave() As Boolean Implements Interfaces.IProjectItemView.PromptToSave
+        Public Function PromptToSave() As Boolean
             ' Yes saves and returns True, No returns True without saving, and any other result
             ' returns False.
             Select Case MsgBox("Save changes?", vbYesNo)
@@ -687,7 +687,7 @@ Namespace Controls
         End Function
 
         <Obsolete("Not implemented.")>
-        Public Sub Save() Implements Interfaces.IProjectItemView.Save
+        Public Sub Save()
             Me.Dirty = False
             Throw New System.NotImplementedException
         End Sub

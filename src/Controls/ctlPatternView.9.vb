@@ -16,7 +16,6 @@ Namespace Controls
         ''' This is the height in pixels of one event lane. Lane n starts n times this value below
         ''' the top of the event view.
         ''' </summary>
-        Public Const EventRowHeight As Integer = 14
 
 #End Region
 

@@ -382,7 +382,7 @@ Namespace Controls
         Private ZoomLevels() As Double
         Private IsInited As Boolean 'change this to a DateTime if you need to cache it
         Public Event Load As LoadEventHandler
-        Private Event PatternLoaded As PatternLoadedEventHandler
+        Public Event PatternLoaded As PatternLoadedEventHandler
         Private _ZoomLevel As Double 'Temporarily kept in this scope.
         Private _NotePropertiesForm As frmNoteProperties
         Dim _ReadOnlyMode As Boolean
@@ -418,6 +418,8 @@ Namespace Controls
         ''' 12 + 2 = 14 pixels per event row.
         ''' </summary>
         Public Const EventRowHeight As Integer = EventHeight + EventSpacing 'default is 14
+        Private Const NoteTextPadding As Integer = 2
+        Private Const NoteTextShadowAdjust As Integer = 1
         Public Const ShrinkOnDrag = True
 #End Region
 
@@ -490,10 +492,10 @@ Namespace Controls
 
 #Region " View Events "
 
-        Private Event PlaybackStarted As PlaybackStartedEventHandler
-        Private Event PlaybackStopped As PlaybackStoppedEventHandler
-        Private Event SelectionChanged As SelectionChangedEventHandler 'Raised after the program finishes the selection process (selecting nothing, selecting one or more notes, changing the selection of one or more notes, etc.)
-        Private Event DebugUpdate As DebugUpdateEventHandler
+        Public Event PlaybackStarted As PlaybackStartedEventHandler
+        Public Event PlaybackStopped As PlaybackStoppedEventHandler
+        Public Event SelectionChanged As SelectionChangedEventHandler 'Raised after the program finishes the selection process (selecting nothing, selecting one or more notes, changing the selection of one or more notes, etc.)
+        Public Event DebugUpdate As DebugUpdateEventHandler
 
 #End Region
 
@@ -541,9 +543,7 @@ Namespace Controls
 
 #Region " Playback Properties "
 
-        Const PLAYBACK_TIMER_INTERVAL As Integer = 50
         Const PLAYBACK_TICKS_PER_MS As Double = 1
-        Const PLAYBACK_PC_TICKS_PER_MUSIC_TICK As Double = 20000
 
         Private WithEvents _SoundPlayer As Player
 

@@ -342,13 +342,13 @@ Partial Public Class ctlProjectTreeView
 		MainSmmeForm.CloseProject()
 	End Sub
 	Private Sub miProjectExportROMOnClick(sender As Object, e As EventArgs) Handles miProjectExportROM.Click
-		Dim p As d = GetRightClickedItem(Of d)()
+		Dim p As Project.Project = GetRightClickedItem(Of Project.Project)()
 		' Both ROM exports stop silently if there is no right-clicked item or no main form.
 		If p Is Nothing OrElse MainSmmeForm Is Nothing Then Return
 		MainSmmeForm.ExportRom(p)
 	End Sub
 	Private Sub miProjectExportIPSOnClick(sender As Object, e As EventArgs) Handles miProjectExportIPS.Click
-		Dim p As d = GetRightClickedItem(Of d)()
+		Dim p As Project.Project = GetRightClickedItem(Of Project.Project)()
 		If p Is Nothing OrElse MainSmmeForm Is Nothing Then Return
 		MainSmmeForm.ExportIps(p)
 	End Sub

@@ -85,7 +85,7 @@ Public Class ctlProjectView
     ''' <remarks></remarks>
     <System.ComponentModel.Browsable(False)> _
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public ReadOnly Property ActiveItem() As Project.ProjectItem
+    Public ReadOnly Property ActiveItem() As Project.ProjectItem Implements Interfaces.IProjectItemView.ActiveItem
         Get
             Return ProjectObject
         End Get

@@ -30,7 +30,7 @@ Public Class ctlSoundFileView
 
 #Region "Playback Members"
 
-    Private WithEvents PlayerOutput As NAudio.Wave.WaveOut
+    Private WithEvents PlayerOutput As NAudio.Wave.IWavePlayer
     Private PlayerByteStream As System.IO.MemoryStream
     Private PlayerWaveStream As NAudio.Wave.RawSourceWaveStream
 
@@ -213,11 +213,11 @@ Public Class ctlSoundFileView
 
 #Region "Controls/UI"
 
-    Public Sub NotifyKeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
+    Public Sub NotifyKeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Implements SMME.Interfaces.IProjectItemView.NotifyKeyDown
 
     End Sub
 
-    Public Sub NotifyKeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs)
+    Public Sub NotifyKeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Implements SMME.Interfaces.IProjectItemView.NotifyKeyUp
 
     End Sub
 
@@ -391,7 +391,13 @@ Public Class ctlSoundFileView
         PlayerWaveStream = New RawSourceWaveStream(PlayerByteStream, Format)
 
         'setup wavePLAYER and play
-        PlayerOutput = New WaveOut()
+        ' WaveOut needs winmm.dll, which only Windows has; elsewhere the stand-in device plays. A
+        ' WaveOut whose Init failed would still crash the finalizer thread, so it is not tried.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+            PlayerOutput = New WaveOut()
+        Else
+            PlayerOutput = New Stubs.SoundDevice()
+        End If
         PlayerOutput.Init(PlayerWaveStream)
         PlayerOutput.Volume = CSng(Velocity)
         PlayerOutput.Play()
@@ -473,7 +479,7 @@ Public Class ctlSoundFileView
         ' Nothing.
         Try
             Do
-                Dim p As Long = PlayerOutput.GetPosition
+                Dim p As Long = CType(PlayerOutput, IWavePosition).GetPosition
                 ' GetPosition counts bytes; at 16-bit mono each sample is 2 bytes, and PitchRatio
                 ' maps played samples back to source samples. A shift of 12 gives ratio 2, so 1000
                 ' bytes played puts the cursor at sample 1000.
@@ -504,7 +510,7 @@ Public Class ctlSoundFileView
         DOCL(String.Join(vbCrLf, pbdebug1.ToArray), TraceCategories.Playback)
     End Sub
 
-    Public Sub RefreshItemData()
+    Public Sub RefreshItemData() Implements SMME.Interfaces.IProjectItemView.RefreshItemData
         ' Rebuilds the streams, then pushes the current data back into the wave view.
         ResetWave()
         LoadSoundFile(SoundFile)

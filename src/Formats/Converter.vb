@@ -845,7 +845,7 @@ Public Module Converter
     Private Function NspcDataToSpcMemFile(ByVal data As NspcData, ByVal SongIndex As Integer) As Byte()
         Globals.TraceMethodStart("NspcDataToSpcMemFile")
 
-        Dim ret As Byte() = NspcDataToSpcMemFile(data, Resources.SpcTemplate, SongIndex)
+        Dim ret As Byte() = NspcDataToSpcMemFile(data, Resources.Global_Resources.SpcTemplate, SongIndex)
 
         Globals.TraceMethodEnd()
 
@@ -866,7 +866,7 @@ Public Module Converter
     Private Sub NspcDataToSpcFile(ByVal data As NspcData, ByVal SavePath As String, ByVal SongIndex As Integer)
         Globals.TraceMethodStart("NspcDataToSpcFile")
 
-        NspcDataToSpcFile(data, SavePath, Resources.SpcTemplate, SongIndex)
+        NspcDataToSpcFile(data, SavePath, Resources.Global_Resources.SpcTemplate, SongIndex)
 
         Globals.TraceMethodEnd()
     End Sub
@@ -890,7 +890,7 @@ Public Module Converter
     Private Function NspcDataToSpcMemFile(ByVal data As NspcData) As Byte()
         Globals.TraceMethodStart("NspcDataToSpcMemFile")
 
-        Dim ret As Byte() = NspcDataToSpcMemFile(data, Resources.SpcTemplate)
+        Dim ret As Byte() = NspcDataToSpcMemFile(data, Resources.Global_Resources.SpcTemplate)
 
         Globals.TraceMethodEnd()
 
@@ -911,7 +911,7 @@ Public Module Converter
     Private Sub NspcDataToSpcFile(ByVal data As NspcData, ByVal SavePath As String)
         Globals.TraceMethodStart("NspcDataToSpcFile")
 
-        NspcDataToSpcFile(data, SavePath, Resources.SpcTemplate)
+        NspcDataToSpcFile(data, SavePath, Resources.Global_Resources.SpcTemplate)
 
         Globals.TraceMethodEnd()
     End Sub

@@ -46,6 +46,11 @@ Public Class frmDebugCollection
         splDebugPattern.SplitterDistance = CInt(splDebugPattern.ClientSize.Width / 2)
     End Sub
 
+    Private Sub SetDataForReal(ByVal LeftText As String, ByVal RightText As String)
+        rtbLeft.Text = LeftText
+        rtbRight.Text = RightText
+    End Sub
+
     ''' <summary>
     ''' Both arguments are dereferenced, so passing Nothing for either throws. Only their
     ''' Disassembly text is used.

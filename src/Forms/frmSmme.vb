@@ -28,7 +28,7 @@ Namespace Forms
 #Region "Classwide Private Fields"
 
         Private Shared _MainForm As frmSmme
-        Dim WithEvents _Project As Project.d
+        Dim WithEvents _Project As Project.Project
         Private _SavedPianoRollZoom As Double = 1
         Private _IsFormClosing As Boolean = False
         <Obsolete("Don't use busy form. Use worker form")> Dim _BusyForm As frmBusy = Nothing
@@ -356,7 +356,7 @@ Namespace Forms
             ' The project pane is shown before the new project is assigned, so the tree rebuild in
             ' the Project setter happens in a visible control.
             splProject.Visible = True
-            Project = SMME.Project.d.NewProject(GlobalConfig.BaseRomPath)
+            Project = SMME.Project.Project.NewProject(GlobalConfig.BaseRomPath)
             RaiseEvent ProjectOpened(Me, EventArgs.Empty)
         End Sub
 
@@ -417,8 +417,8 @@ Namespace Forms
         End Function
 
         Private Function OpenProjectSubproc(Path As String) As Boolean
-            Dim prj As Project.d = SMME.Project.d.OpenProject(Path)
-            ' Nothing from Project.d.OpenProject leaves the current project in place.
+            Dim prj As Project.Project = SMME.Project.Project.OpenProject(Path)
+            ' Nothing from Project.Project.OpenProject leaves the current project in place.
             If prj Is Nothing Then Return False
             Project = prj
             Return True
@@ -441,7 +441,7 @@ Namespace Forms
         End Function
 
         Private Function ImportSpcSubproc(Path As String) As Boolean
-            Dim prj As Project.d = SMME.Project.d.NewProjectFromSpcFile(Path)
+            Dim prj As Project.Project = SMME.Project.Project.NewProjectFromSpcFile(Path)
             If prj Is Nothing Then Return False
             Project = prj
             Return True
@@ -472,9 +472,9 @@ Namespace Forms
         ''' project or its dirty state. With AutoEvents off, the same project object is exported as
         ''' is.
         ''' </summary>
-        Private Function PreProcessProject(Project As Project.d, Options As Project.d.ExportOptions) As Project.d
+        Private Function PreProcessProject(Project As Project.Project, Options As Project.Project.ExportOptions) As Project.Project
             If Options.AutoEvents Then
-                Dim pr As Project.d = Project.MakeDeepCopy2(True)
+                Dim pr As Project.Project = Project.MakeDeepCopy2(True)
                 pr.AutoAddEvents()
                 Return pr
             Else
@@ -486,9 +486,9 @@ Namespace Forms
             If Project IsNot Nothing Then ExportRom(Project)
         End Sub
 
-        Public Sub ExportRom(prj As Project.d)
-            Dim Options As Project.d.ExportOptions = SMME.Project.d.ExportOptions.FromConfig
-            Dim prj2 As Project.d = PreProcessProject(prj, Options)
+        Public Sub ExportRom(prj As Project.Project)
+            Dim Options As Project.Project.ExportOptions = SMME.Project.Project.ExportOptions.FromConfig
+            Dim prj2 As Project.Project = PreProcessProject(prj, Options)
             ' Warnings are checked on the preprocessed copy, so auto-added events are included.
             ' The warnings dialog must return Ignore for the export to continue.
             If Not Options.SupressWarnings Then
@@ -517,9 +517,9 @@ Namespace Forms
             If Project IsNot Nothing Then ExportIps(Project)
         End Sub
 
-        Public Sub ExportIps(prj As Project.d)
-            Dim Options As Project.d.ExportOptions = SMME.Project.d.ExportOptions.FromConfig
-            Dim prj2 As Project.d = PreProcessProject(prj, Options)
+        Public Sub ExportIps(prj As Project.Project)
+            Dim Options As Project.Project.ExportOptions = SMME.Project.Project.ExportOptions.FromConfig
+            Dim prj2 As Project.Project = PreProcessProject(prj, Options)
             If Not Options.SupressWarnings Then
                 If Not CheckForWarnings(prj2) Then Exit Sub
             End If
@@ -740,7 +740,7 @@ Namespace Forms
             End While
         End Function
 
-        Public Function CheckForWarnings(Project As Project.d) As Boolean
+        Public Function CheckForWarnings(Project As Project.Project) As Boolean
             If Project Is Nothing Then Return False
             Dim Warns As New Project.Warnings(Project)
             Warns.Check()
@@ -867,8 +867,8 @@ Namespace Forms
                 ' would open no view. A Sheet switches on no view, which leaves ActiveViewType at
                 ' None, and HideAllButActiveView then hides every view.
                 Select Case NodeObject.GetType
-                    Case GetType(Project.d)
-                        Dim Project1 As Project.d = NodeObject
+                    Case GetType(Project.Project)
+                        Dim Project1 As Project.Project = NodeObject
                         ProjectView.Reset()
                         ProjectView.LoadProject(Project1)
                         SwitchOnProjectView()
@@ -1212,7 +1212,7 @@ Namespace Forms
 
                 Dim pbtsbytes As Byte() = pbts.ToBytes()
 
-                Dim nspcdisasm As String = NSPC.Globals.DisassembleNspcPattern(pbtsbytes, -1)
+                Dim nspcdisasm As String = NSPC.NspcGlobals.DisassembleNspcPattern(pbtsbytes, -1)
 
                 Clipboard.SetText(nspcdisasm)
             End If
@@ -1307,7 +1307,7 @@ Namespace Forms
         End Sub
 
         Private Sub OnDebugCopyTestClick(sender As Object, e As System.EventArgs) Handles miDebugCopyTest.Click
-            Dim np As Project.d = Project.MakeProjectDeepCopy()
+            Dim np As Project.Project = Project.MakeDeepCopy2()
         End Sub
 
         Private Sub OnDebugCompTestClick(sender As Object, e As System.EventArgs) Handles miDebugCompTest.Click
@@ -1566,7 +1566,7 @@ Namespace Forms
         Public Sub Rom2Nd2Proj2Spc(RomPath As String, SpcPath As String, CollectionIndex As Integer, Optional SongIndex As Integer = 0)
             Dim Rom As New SmRom(RomPath)
             Try
-                Dim Proj As d = d.NewProject(RomPath)
+                Dim Proj As Project.Project = SMME.Project.Project.NewProject(RomPath)
                 ' GetMusicAddress supplies the ROM address for this collection index, and
                 ' Collections is indexed with the same number.
                 Dim Data As NspcData = Proj.Collections(CollectionIndex).ToNspcData(CUInt(GetMusicAddress(Rom, CollectionIndex)), -1, False, Nothing)
@@ -1591,7 +1591,7 @@ Namespace Forms
         Public Function Rom2Nd2Proj2Pj(RomPath As String, CollectionIndex As Integer) As String
             Dim Rom As New SmRom(RomPath)
             Try
-                Dim Proj As d = d.NewProject(RomPath)
+                Dim Proj As Project.Project = SMME.Project.Project.NewProject(RomPath)
                 Dim Data As NspcData = Proj.Collections(CollectionIndex).ToNspcData(CUInt(GetMusicAddress(Rom, CollectionIndex)), -1, False, Nothing)
                 Return Data.DumpToPjText(16)
             Catch ex As Exception
@@ -1728,11 +1728,11 @@ Namespace Forms
         ''' WithEvents, assigning also moves the Handles _Project handlers from the old project to
         ''' the new one.
         ''' </summary>
-        <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> Public Property Project() As Project.d
+        <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> Public Property Project() As Project.Project
             Get
                 Return _Project
             End Get
-            Set(value As Project.d)
+            Set(value As Project.Project)
                 _Project = value
                 If ProjectTreeView IsNot Nothing Then ProjectTreeView.RefreshProjectTree(Nothing)
             End Set

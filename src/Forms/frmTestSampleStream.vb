@@ -140,6 +140,18 @@ Public Class frmTestSampleStream
         PM = New PlaybackManager(Inst)
         PM.Init(Me)
     End Sub
+    ''' <summary>
+    ''' Samples 16-bit samples at 32 kHz of a sawtooth rising from -Volume to +Volume of full scale,
+    ''' Frequency times a second: 160000 samples at 440 Hz and 0.3 are five seconds peaking at 9830.
+    ''' </summary>
+    Private Function GenSawWaveSigned(ByVal Samples As Integer, ByVal Frequency As Double, ByVal Volume As Double) As Short()
+        Dim Wave(Samples - 1) As Short
+        For i As Integer = 0 To Samples - 1
+            Dim Phase As Double = (i * Frequency / 32000) Mod 1
+            Wave(i) = CShort((Phase * 2 - 1) * Volume * Short.MaxValue)
+        Next
+        Return Wave
+    End Function
     Private Sub StartPlayback()
         PM.Start()
         btnStartStop.Text = "Stop"

@@ -6,7 +6,7 @@ Namespace NSPC
 ''' in IntelliSense.
 ''' </summary>
 <HideModuleName()>
-Public Module Globals
+Public Module NspcGlobals
 
     Public Const NumNoteLengthBytes As Byte = 24
 

@@ -704,7 +704,7 @@ Namespace NSPC
                                             InstructionBytes = 2
                                         End If
                                     Else
-                                        InstructionBytes = Globals.GetNumInstructionBytes(Instruction)
+                                        InstructionBytes = NspcGlobals.GetNumInstructionBytes(Instruction)
                                         If InstructionBytes = -1 Then
                                             Throw New Exception("Could not determine length of instruction")
                                         End If
@@ -793,13 +793,13 @@ Namespace NSPC
                                         Else
                                             InstructionLength = 2
                                         End If
-                                    ElseIf Globals.OneByteOpcodes.Contains(Me.Data(i)) Then
+                                    ElseIf NspcGlobals.OneByteOpcodes.Contains(Me.Data(i)) Then
                                         InstructionLength = 1
-                                    ElseIf Globals.TwoByteOpcodes.Contains(Me.Data(i)) Then
+                                    ElseIf NspcGlobals.TwoByteOpcodes.Contains(Me.Data(i)) Then
                                         InstructionLength = 2
-                                    ElseIf Globals.ThreeByteOpcodes.Contains(Me.Data(i)) Then
+                                    ElseIf NspcGlobals.ThreeByteOpcodes.Contains(Me.Data(i)) Then
                                         InstructionLength = 3
-                                    ElseIf Globals.FourByteOpcodes.Contains(Me.Data(i)) Then
+                                    ElseIf NspcGlobals.FourByteOpcodes.Contains(Me.Data(i)) Then
                                         InstructionLength = 4
                                     Else
                                         Throw New Exception("looks like we missed an opcode")
@@ -862,7 +862,7 @@ Namespace NSPC
 
                             ' Splitting on both CR and LF with RemoveEmptyEntries keeps CRLF line
                             ' ends from producing blank lines.
-                            Dim z = Globals.DisassembleNspcPattern(x, -1).Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                            Dim z = NspcGlobals.DisassembleNspcPattern(x, -1).Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                             If z.Length > 0 Then
                                 ' Only the first disassembled line carries the ROM/SPC address
                                 ' prefix. The rest are indented to line up under it.
@@ -907,13 +907,13 @@ Namespace NSPC
                                 Else
                                     InstructionBytes = 2
                                 End If
-                            ElseIf Globals.OneByteOpcodes.Contains(Me.Data(i)) Then
+                            ElseIf NspcGlobals.OneByteOpcodes.Contains(Me.Data(i)) Then
                                 InstructionBytes = 1
-                            ElseIf Globals.TwoByteOpcodes.Contains(Me.Data(i)) Then
+                            ElseIf NspcGlobals.TwoByteOpcodes.Contains(Me.Data(i)) Then
                                 InstructionBytes = 2
-                            ElseIf Globals.ThreeByteOpcodes.Contains(Me.Data(i)) Then
+                            ElseIf NspcGlobals.ThreeByteOpcodes.Contains(Me.Data(i)) Then
                                 InstructionBytes = 3
-                            ElseIf Globals.FourByteOpcodes.Contains(Me.Data(i)) Then
+                            ElseIf NspcGlobals.FourByteOpcodes.Contains(Me.Data(i)) Then
                                 InstructionBytes = 4
                             Else
                                 Throw New Exception("looks like we missed an opcode")
@@ -940,7 +940,7 @@ Namespace NSPC
                         sb.AppendLine()
                         sb.AppendLine(String.Format("; Subroutine ${0}", sra.ToString("X4")))
                         sb.AppendLine("{")
-                        Dim z = Globals.DisassembleNspcPattern(submacdata, -1).Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                        Dim z = NspcGlobals.DisassembleNspcPattern(submacdata, -1).Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                         If z.Length > 0 Then
                             sb.Append(String.Format("{0}/${1:X4}    db ", Snes.SnesRom.LoROMToPJString(Me.MapEntry.RomBlockAddress, sarad), sra))
                             sb.AppendLine(z(0))

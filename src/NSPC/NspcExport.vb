@@ -234,14 +234,14 @@ Namespace NSPC
         ''' Compact mode needs every collection from the first non-skipped index onward to be
         ''' present. Skipping Common starts at 1, and skipping CommonAndTitle starts at 2.
         ''' </summary>
-        Public Function CanCompact(Options As Project.ExportOptions) As Boolean
+        Public Function CanCompact(Options As Project.Project.ExportOptions) As Boolean
             Dim Offset As Integer
             Select Case Options.Skip
-                Case Project.ExportSkipOptions.None
+                Case Project.Project.ExportSkipOptions.None
                     Offset = 0
-                Case Project.ExportSkipOptions.Common
+                Case Project.Project.ExportSkipOptions.Common
                     Offset = 1
-                Case Project.ExportSkipOptions.CommonAndTitle
+                Case Project.Project.ExportSkipOptions.CommonAndTitle
                     Offset = 2
                 Case Else
                     Offset = 0
@@ -253,7 +253,7 @@ Namespace NSPC
         End Function
 
         ''' <summary>Calculates deltas for exporting the changes made to this project</summary>
-        Public Function GetDeltas(Options As Project.ExportOptions, Optional Status As Globals.StatusCallback = Nothing, Optional SubStatus As Globals.StatusCallback = Nothing) As Delta()
+        Public Function GetDeltas(Options As Project.Project.ExportOptions, Optional Status As Globals.StatusCallback = Nothing, Optional SubStatus As Globals.StatusCallback = Nothing) As Delta()
             If Status IsNot Nothing Then Status("Aligning collections")
 
             ' Always recalculated here, because collections may have been edited since the last
@@ -290,15 +290,15 @@ Namespace NSPC
             Dim NextOffset As UInt32
             Dim AvailableSize As UInt32
             Select Case Options.Skip
-                Case Project.ExportSkipOptions.None
+                Case Project.Project.ExportSkipOptions.None
                     Offset = 0
                     FirstOffset = SM.Globals.CommonData_FirstOffset
                     AvailableSize = SM.Globals.AllData_Length
-                Case Project.ExportSkipOptions.Common
+                Case Project.Project.ExportSkipOptions.Common
                     Offset = 1
                     FirstOffset = SM.Globals.NonCommonData_FirstOffset
                     AvailableSize = SM.Globals.Usable_Length
-                Case Project.ExportSkipOptions.CommonAndTitle
+                Case Project.Project.ExportSkipOptions.CommonAndTitle
                     Offset = 2
                     FirstOffset = SM.Globals.NonCommonData_FirstOffset_SkipTitle
                     AvailableSize = SM.Globals.Usable_Length_SkipTitle
@@ -376,9 +376,9 @@ Namespace NSPC
             Return Deltas.ToArray()
         End Function
 
-        Public Function GetEffectiveMode(Options As Project.ExportOptions) As ExportModes
+        Public Function GetEffectiveMode(Options As Project.Project.ExportOptions) As ExportModes
             Select Case Options.Alignment
-                Case Project.ExportAlignmentOptions.Auto
+                Case Project.Project.ExportAlignmentOptions.Auto
                     ' Auto picks Preserve only when every collection already fits without
                     ' compression.
                     If CanAllCollectionsFit() Then
@@ -386,13 +386,13 @@ Namespace NSPC
                     Else
                         Return ExportModes.Compact
                     End If
-                Case Project.ExportAlignmentOptions.AutoNoCompress
+                Case Project.Project.ExportAlignmentOptions.AutoNoCompress
                     Throw New NotImplementedException()
-                Case Project.ExportAlignmentOptions.Compact
+                Case Project.Project.ExportAlignmentOptions.Compact
                     Return ExportModes.Compact
-                Case Project.ExportAlignmentOptions.ModifiedOnly
+                Case Project.Project.ExportAlignmentOptions.ModifiedOnly
                     Return ExportModes.ModifiedOnly
-                Case Project.ExportAlignmentOptions.Preserve
+                Case Project.Project.ExportAlignmentOptions.Preserve
                     Return ExportModes.Preserve
                 Case Else
                     Throw New Exception("Invalid alignment option")

@@ -45,7 +45,7 @@ Public Class Collection
         End Get
     End Property
 
-    Private _NoteVolumeTable As Byte() = NSPC.Globals.DefaultNoteVolumeTable
+    Private _NoteVolumeTable As Byte() = NSPC.NspcGlobals.DefaultNoteVolumeTable
     Public Property NoteVolumeTable() As [Byte]()
         Get
             Return _NoteVolumeTable
@@ -54,7 +54,7 @@ Public Class Collection
             _NoteVolumeTable = value
         End Set
     End Property
-    Private _NoteRingTable As Byte() = NSPC.Globals.DefaultNoteRingTable
+    Private _NoteRingTable As Byte() = NSPC.NspcGlobals.DefaultNoteRingTable
     Public Property NoteRingTable() As [Byte]()
         Get
             Return _NoteRingTable

@@ -1,5 +1,5 @@
 Namespace Project
-Public Module Globals
+Public Module ProjectGlobals
 
     Public Const ItemPathToken_ProjectName As String = "%ProjectName%"
 

@@ -305,7 +305,7 @@ Public Class Pattern
     ''' The copy takes its project, parent and file index from the arguments, so Sheet must not be
     ''' Nothing. No SheetLength is copied, so the length comes from that sheet.
     ''' </summary>
-    Public Function MakeDeepCopy2(ByVal Project As d, ByVal Sheet As Sheet) As Pattern
+    Public Function MakeDeepCopy2(ByVal Project As Project, ByVal Sheet As Sheet) As Pattern
         Dim ret As New Pattern
         DeepCopyBasePropsTo2(ret)
         With ret
@@ -325,7 +325,7 @@ Public Class Pattern
         Return ret
     End Function
 
-    Public Function MakeDeepCopyForItemExport(ByVal Project As d, ByVal Sheet As Sheet) As Pattern
+    Public Function MakeDeepCopyForItemExport(ByVal Project As Project, ByVal Sheet As Sheet) As Pattern
         Dim ret As New Pattern
         DeepCopyBasePropsTo2(ret)
         With ret

@@ -214,7 +214,7 @@ Namespace Project
                     controllerSheet.OriginalSpcLength = nspcSheet.SpcLength
 
                     ' CUInt throws OverflowException if TotalLength is negative.
-                    controllerSheet(False) = CUInt(nspcSheet.TotalLength)
+                    controllerSheet.Length(False) = CUInt(nspcSheet.TotalLength)
 
                     For ip = 0 To 7
                         Dim PatternAddress = nspcSheet.Tracks(ip)
@@ -658,19 +658,19 @@ Namespace Project
                     Dim nspcSheet = nspcSequenceItem.Sheet
                     Dim item As SequenceItem = Nothing
                     Select Case nspcSequenceItem.Type
-                        Case 1
+                        Case NSPC.Music.SequenceItem.SequenceItemTypes.PlaySheet
                             If nspcSheet Is Nothing Then
                                 Continue For
                             End If
                             ' Every non-Nothing sheet was registered in the first pass, so this
                             ' lookup finds it.
                             item = New SequenceItem(BaseSheetAddresses(nspcSheet.SpcAddress))
-                        Case 2
+                        Case NSPC.Music.SequenceItem.SequenceItemTypes.PlaySheetN
                             If nspcSheet Is Nothing Then
                                 Continue For
                             End If
                             item = New SequenceItem(BaseSheetAddresses(nspcSheet.SpcAddress), nspcSequenceItem.PlayTimes)
-                        Case 3
+                        Case NSPC.Music.SequenceItem.SequenceItemTypes.[Loop]
                             ' CShort throws OverflowException if LoopIndex is outside the Short
                             ' range.
                             controllerSong.SequenceLoopIndex = CShort(nspcSequenceItem.LoopIndex)

@@ -233,10 +233,10 @@ Namespace Project
             ' Rom-type files take no Filename because they are located by their ROM path and
             ' offsets. Brr and Wav files need the filename, and any other type throws.
             Select Case SF.FileType
-                Case SoundFileTypes.Rom
-                Case SoundFileTypes.Brr
+                Case SoundFile.SoundFileTypes.RomBrr
+                Case SoundFile.SoundFileTypes.FileBrr
                     NewFile.Filename = SF.Filename
-                Case SoundFileTypes.Wav
+                Case SoundFile.SoundFileTypes.FileWav
                     NewFile.Filename = SF.Filename
                 Case Else
                     Throw New Exception("unexpected sound file type")

@@ -4,10 +4,6 @@ Namespace Project
 Partial Public Class Project
     Inherits ProjectItem
 
-    '
-    ' Static Constants
-    '
-    Public Const NumCollections As Integer = 25
 
     '*******************************************************************************************************************
     '* INSTANCE METHODS

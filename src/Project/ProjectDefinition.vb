@@ -5,7 +5,7 @@ Namespace Project
     ''' Represents an SMME project
     ''' </summary>
     <DebuggerDisplay("{Name}")>
-    Partial Public Class ProjectDefinition
+    Partial Public Class Project
         Inherits ProjectItem
 
 #Region "Constants"
@@ -457,7 +457,7 @@ Namespace Project
 
         Public ReadOnly Property OriginalCollectionAddresses() As UInteger()
             Get
-                Dim BaseProject As ProjectDefinition
+                Dim BaseProject As Project
                 With Me
                     ' A derived project reads the original addresses from its base project, so
                     ' BaseProject must be set unless this is itself a base project. The result has
@@ -483,7 +483,7 @@ Namespace Project
 
         Public ReadOnly Property OriginalCollectionLengths() As UInteger()
             Get
-                Dim BaseProject As ProjectDefinition
+                Dim BaseProject As Project
                 With Me
                     ' Same rule as OriginalCollectionAddresses: BaseProject must be set unless
                     ' this is a base project.
@@ -543,11 +543,11 @@ Namespace Project
         ''' <summary>
         ''' The project is its own project. Assigning a value does nothing.
         ''' </summary>
-        Public Overrides Property Project() As ProjectDefinition
+        Public Overrides Property Project() As Project
             Get
                 Return Me
             End Get
-            Set(ByVal value As ProjectDefinition)
+            Set(ByVal value As Project)
 
             End Set
         End Property
@@ -688,7 +688,7 @@ Namespace Project
         ''' Invokes the ContentChanged event
         ''' </summary>
         ''' <param name="ChangedItem">The item that was directly affected by the modification</param>
-        Public Sub RaiseContentChanged(ByVal ChangedItem As ProjectItem)
+        Public Overloads Sub RaiseContentChanged(ByVal ChangedItem As ProjectItem)
             RaiseContentChanged(ChangedItem, False)
         End Sub
 
@@ -696,7 +696,7 @@ Namespace Project
         ''' Invokes the ContentChanged event
         ''' </summary>
         ''' <param name="ChangedItem">The item that was directly affected by the modification</param>
-        Public Sub RaiseContentChanged(ByVal ChangedItem As ProjectItem, ByVal OnlyIfLoaded As Boolean)
+        Public Overloads Sub RaiseContentChanged(ByVal ChangedItem As ProjectItem, ByVal OnlyIfLoaded As Boolean)
             If OnlyIfLoaded AndAlso Not IsLoaded Then Return
 
             ' As with ItemAdded, the dirty flag is set before the event is raised.

@@ -4,7 +4,7 @@ Imports SMME.SM
 Imports SMME.Snes
 
 Namespace Project
-Partial Public Class ProjectFile
+Partial Public Class Project
 	Inherits ProjectItem
 
 	''' <summary>
@@ -41,7 +41,7 @@ Partial Public Class ProjectFile
 
 			'convert collection from NSPC to project
 			Dim nspcCollection = Formats.Converter.ToNspcCollectionByIndex(rom, collectionCounter, True, True)
-			Dim newCollection As New Project.Collection
+			Dim newCollection As New Collection
 			newCollection.IsReadOnly = makeReadOnly
 			' This copies the default name before the known name is assigned below, so
 			' OriginalName keeps the default.
@@ -318,7 +318,7 @@ Partial Public Class ProjectFile
 					'? already inited
 					If collSheetDict.ContainsKey(nspcSheet.SpcAddress) Then Continue For
 
-					Dim newSheet As New Project.Sheet
+					Dim newSheet As New Sheet
 					newSheet.IsReadOnly = makeReadOnly
 					newSheet.OriginalName = newSheet.Name
 					newSheet.Project = Me
@@ -333,7 +333,7 @@ Partial Public Class ProjectFile
 
 					newSheet.Name = SM.Names.Names.GetKnownSheetName(nspcSheet.RomAddress, sheetCounter, True)
 					' Sets the sheet's length to the total tick length of the source sheet.
-					newSheet(False) = CUInt(nspcSheet.TotalLength)
+					newSheet.Length(False) = CUInt(nspcSheet.TotalLength)
 
 					'channels
 					For t4 = 0 To 7
@@ -344,7 +344,7 @@ Partial Public Class ProjectFile
 
 						'expand nspc routine
 						Dim nspcRoutine As NSPC.Music.Routine = nspcCollection.ExpandRoutine(routAddr)
-						Dim newPattern As New Project.Pattern
+						Dim newPattern As New Pattern
 						newPattern.IsReadOnly = makeReadOnly
 						newPattern.Name = "Channel " & (t4 + 1).ToString
 						newPattern.OriginalName = newPattern.Name
@@ -363,10 +363,10 @@ Partial Public Class ProjectFile
 						newPattern.OriginalSpcLength = nspcRoutine.SpcLength
 
 						'nspc declarations
-						Dim nspcCurrentNote As Project.Note = Nothing
-						Dim nspcCurrentTremolo As Project.Event = Nothing
-						Dim nspcCurrentVibrato As Project.Event = Nothing
-						Dim nspcCurrentSlide As Project.Event = Nothing
+						Dim nspcCurrentNote As Note = Nothing
+						Dim nspcCurrentTremolo As [Event] = Nothing
+						Dim nspcCurrentVibrato As [Event] = Nothing
+						Dim nspcCurrentSlide As [Event] = Nothing
 						Dim nspcCurrentPercussionBase As SByte = 0
 						Dim nspcLastNoteTick As Integer = 0
 						Dim nspcNextTick As Integer = 0
@@ -376,7 +376,7 @@ Partial Public Class ProjectFile
 						Dim nspcVolume As Byte = 15
 
 						'each NSPC instruction
-						Dim hashInstruments As New Dictionary(Of Integer, Project.Event)
+						Dim hashInstruments As New Dictionary(Of Integer, [Event])
 						For t = 0 To nspcRoutine.Instructions.Length - 1
 							Dim nspcInstruction = nspcRoutine.Instructions(t)
 
@@ -433,7 +433,7 @@ Partial Public Class ProjectFile
 									End If
 
 								Case NSPC.Instructions.Commands.Note
-									Dim newNote As New Project.Note(newPattern)
+									Dim newNote As New Note(newPattern)
 									newNote.Tick = nspcNextTick
 									newNote.NoteValue = DirectCast(nspcInstruction, NSPC.Instructions.Note).NoteValue
 									newNote.VolMultIndex = nspcVolume
@@ -448,7 +448,7 @@ Partial Public Class ProjectFile
 								'do nothing
 
 								Case NSPC.Instructions.Commands.Percussion
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.Percussion
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.Percussion)
@@ -461,13 +461,13 @@ Partial Public Class ProjectFile
 
 								Case NSPC.Instructions.Commands.SetInstrument
 									Dim alreadyExists As Boolean
-									Dim evt As Project.Event
+									Dim evt As [Event]
 									If hashInstruments.ContainsKey(nspcNextTick) Then
 										alreadyExists = True
 										evt = hashInstruments(nspcNextTick)
 									Else
 										alreadyExists = False
-										evt = New Project.Event(newPattern)
+										evt = New [Event](newPattern)
 										hashInstruments.Add(nspcNextTick, evt)
 									End If
 									evt.EventType = EventTypes.SetInstrument
@@ -494,7 +494,7 @@ Partial Public Class ProjectFile
 									End If
 
 								Case NSPC.Instructions.Commands.ChannelPan
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.ChannelPan
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.ChannelPan)
@@ -502,7 +502,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.ChannelPanSlide
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.ChannelSlidePan
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.ChannelPanSlide)
@@ -511,7 +511,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.VibratoOn
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.Vibrato
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.VibratoOn)
@@ -525,7 +525,7 @@ Partial Public Class ProjectFile
 								'do nothing
 
 								Case NSPC.Instructions.Commands.SongVolume
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SongVolume
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SongVolume)
@@ -533,7 +533,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SongVolumeSlide
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SongSlideVolume
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SongVolumeSlide)
@@ -543,7 +543,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SongTempo
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.Tempo
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SongTempo)
@@ -551,7 +551,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SongTempoSlide
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SongSlideTempo
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SongTempoSlide)
@@ -561,7 +561,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SongTranspose
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SongTranspose
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SongTranspose)
@@ -569,7 +569,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.ChannelTranspose
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.ChannelTranspose
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.ChannelTranspose)
@@ -577,7 +577,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.TremoloOn
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.Tremolo
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.TremoloOn)
@@ -591,7 +591,7 @@ Partial Public Class ProjectFile
 								'do nothing
 
 								Case NSPC.Instructions.Commands.ChannelVolume
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.ChannelVolume
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.ChannelVolume)
@@ -599,7 +599,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.ChannelVolumeSlide
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.ChannelSlideVolume
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.ChannelVolumeSlide)
@@ -617,7 +617,7 @@ Partial Public Class ProjectFile
 									Throw New Exception("Invalid NSPC instruction")
 
 								Case NSPC.Instructions.Commands.VibratoSlide
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SlideVibrato
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.VibratoSlide)
@@ -626,7 +626,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SlideOut
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SlideOut
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SlideOut)
@@ -638,7 +638,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SlideIn
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SlideIn
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SlideIn)
@@ -650,14 +650,14 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SlideEnd
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.EndSlide
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SlideEnd)
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.ChannelFineTune
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.FineTune
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.ChannelFineTune)
@@ -665,7 +665,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SetEchoSources
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.EchoSources
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SetEchoSources)
@@ -675,13 +675,13 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.EchoOff
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.EchoOff
 									evt.Tick = nspcNextTick
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SetEchoParams
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.EchoParams
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SetEchoParams)
@@ -691,7 +691,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.EchoVolumeSlide
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SlideEchoVolume
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.EchoVolumeSlide)
@@ -704,7 +704,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.PitchSlide
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SlidePitch
 									' Unlike the other events, this one is placed at the tick
 									' where the last Note, Rest or Tie started, not at the next
@@ -718,7 +718,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.SetPercussionBase
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.PercussionBase
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.SetPercussionBase)
@@ -730,7 +730,7 @@ Partial Public Class ProjectFile
 									newPattern.Events.Add(evt)
 
 								Case NSPC.Instructions.Commands.ChannelMute
-									Dim evt As New Project.Event(newPattern)
+									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.ChannelMute
 									evt.Tick = nspcNextTick
 									newPattern.Events.Add(evt)
@@ -783,18 +783,18 @@ Partial Public Class ProjectFile
 					Dim seqItem As SequenceItem = Nothing
 
 					Select Case nspcSeqItem.Type
-						Case SequenceTypes.Sheet
+						Case NSPC.Music.SequenceItem.SequenceItemTypes.PlaySheet
 							If nspcSheet Is Nothing Then Continue For
 							' This lookup succeeds for every non-null sheet, because the sheet
 							' loop above added each one.
 							seqItem = New SequenceItem(collSheetDict(nspcSheet.SpcAddress))
 
-						Case SequenceTypes.PlaySheet
+						Case NSPC.Music.SequenceItem.SequenceItemTypes.PlaySheetN
 							If nspcSheet Is Nothing Then Continue For
 							seqItem = New SequenceItem(collSheetDict(nspcSheet.SpcAddress), nspcSeqItem.PlayTimes)
 
 						' A transition adds no sequence item. It only sets the song's loop index.
-						Case SequenceTypes.Transition
+						Case NSPC.Music.SequenceItem.SequenceItemTypes.[Loop]
 							newSong.SequenceLoopIndex = CShort(nspcSeqItem.LoopIndex)
 							Continue For
 

@@ -2,30 +2,6 @@ Namespace Project
 Partial Public Class Project
     Inherits ProjectItem
 
-    Public Const NumCollections As Integer = &H19
-    Public Const InstrumentIdThreshold As Integer = 20000
-
-    Public Shared ReadOnly DefaultEchoSources As Byte()
-    Public Shared ReadOnly DefaultEchoParams As Byte()
-
-    Private _IsNew As Boolean
-    Private _IsDirty As Boolean
-    Private _IsLoaded As Boolean
-    Private _ProjectFilename As String
-    Private _ProjectFolder As String
-    Private _Collections() As Collection
-    Private _BaseRomPath As String
-    Private _BaseRomHash() As Byte
-    Private _Author As String
-    Private _Notes As String
-    Private _LastNodePath As String
-    Private _ExpandedNodes As List(Of String)
-    Private _BaseProject As BaseProject
-    Private _ProjectType As ProjectTypes
-    Private _LastFileIndex As Integer
-    Private _NextInstrumentId As Integer
-    Private _MusicPointersAddress As UInteger
-    Private _NumMusicPointers As Byte
 
 #Region "Automatic Auto-added Pattern Events"
     ''' <summary>

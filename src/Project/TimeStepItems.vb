@@ -30,16 +30,16 @@ Public Class TimeStepItems
     ''' <summary>
     ''' Gets all items that exist at this time point.
     ''' </summary>
-    Public ReadOnly Property AllItems As Patterns.PatternItem()
+    Public ReadOnly Property AllItems As PatternItem()
         Get
-            Dim tList As New List(Of Patterns.PatternItem)
+            Dim tList As New List(Of PatternItem)
             tList.AddRange(Events)
             tList.AddRange(ImEvents)
             If ImNote IsNot Nothing Then tList.Add(ImNote)
             If ImNoteLength IsNot Nothing Then tList.Add(ImNoteLength)
             ' The comparer sets the final order, so the order in which the lists are added here
             ' does not matter.
-            tList.Sort(New Patterns.PatternItem.NspcOrderComparer)
+            tList.Sort(New PatternItem.NspcOrderComparer)
             Return tList.ToArray
         End Get
     End Property

@@ -5,14 +5,11 @@ Imports SMME.Async
 Imports SMME.Forms
 
 Namespace Project
-    Partial Public Class d
+    Partial Public Class Project
         Inherits ProjectItem
 
 #Region "Properties"
 
-        Private _IsDirty As Boolean
-        Private _IsLoaded As Boolean
-        Private _LastFileIndex As Integer
 
 #End Region 'Properties
 
@@ -419,7 +416,7 @@ Namespace Project
 #Region "ProjectItem"
 
         Protected Friend Overrides Function MakeDeepCopy() As ProjectItem
-            Dim Result As New d
+            Dim Result As New Project
             Me.DeepCopyBasePropsTo(Result)
 
             Result.IsNew = Me.IsNew

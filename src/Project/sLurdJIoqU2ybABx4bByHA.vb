@@ -480,7 +480,7 @@ Public Class Instrument
     ''' Writes the backing fields directly and attaches the copy to the given project and
     ''' collection, taking the collection's file index.
     ''' </summary>
-    Public Function MakeDeepCopy2(ByVal Project As Project.Project, ByVal Collection As Collection) As Instrument
+    Public Function MakeDeepCopy2(ByVal Project As Project, ByVal Collection As Collection) As Instrument
         Dim c As New Instrument
 
         DeepCopyBasePropsTo2(c)
@@ -507,7 +507,7 @@ Public Class Instrument
     ''' Same as MakeDeepCopy2 apart from the base copy step, and SoundFileFileIndex is not carried
     ''' over.
     ''' </summary>
-    Public Function MakeCopyForOtherCollection(ByVal Project As Project.Project, ByVal Collection As Collection) As Instrument
+    Public Function MakeCopyForOtherCollection(ByVal Project As Project, ByVal Collection As Collection) As Instrument
         Dim c As New Instrument
 
         CopyForOtherCollectionTo(c)

@@ -61,7 +61,7 @@ Public Module Verify
                             ' The table pointer is a 3-byte LoROM address and must be converted to
                             ' a file offset before seeking.
                             Dim StartAddressPointer As UInteger = ReadUInt24(br)
-                            Dim StartOffset As UInteger = SnesRom.LoROMToOffset(StartAddressPointer)
+                            Dim StartOffset As UInteger = Snes.SnesRom.LoROMToOffset(StartAddressPointer)
                             fstr.Seek(StartOffset, SeekOrigin.Begin)
                             ' iterate through them
                             While (True)

@@ -29,13 +29,13 @@ Namespace Sound
         Public Property PlaybackState As PlaybackStates
 
         Public Sub New(ByVal Instrument As Instrument)
-            Globals.DOCL("PlaybackManager.New", TraceCategories.Playback)
+            SMME.Globals.DOCL("PlaybackManager.New", TraceCategories.Playback)
             Me.Instrument = Instrument
             Me.PlaybackState = PlaybackStates.Uninitialized
         End Sub
 
         Public Sub Init(ByVal Owner As System.Windows.Forms.Control)
-            Globals.DOCL("PlaybackManager.Init", TraceCategories.Playback)
+            SMME.Globals.DOCL("PlaybackManager.Init", TraceCategories.Playback)
             Me.Renderer = New Renderer
             Me.Renderer.Init(Owner)
             InitTest()
@@ -56,7 +56,7 @@ Namespace Sound
         End Sub
 
         Public Sub Start()
-            Globals.DOCL("PlaybackManager.Start", TraceCategories.Playback)
+            SMME.Globals.DOCL("PlaybackManager.Start", TraceCategories.Playback)
             ' Only valid from Stopped, so calling before Init or while already playing throws.
             ' Clearing both note fields keeps a leftover note from resuming.
             If Me.PlaybackState = PlaybackStates.Stopped Then
@@ -70,7 +70,7 @@ Namespace Sound
         End Sub
 
         Public Sub [Stop]()
-            Globals.DOCL("PlaybackManager.[Stop]", TraceCategories.Playback)
+            SMME.Globals.DOCL("PlaybackManager.[Stop]", TraceCategories.Playback)
             ' Only valid while Playing.
             If Me.PlaybackState = PlaybackStates.Playing Then
                 Me.Renderer.Stop()
@@ -140,7 +140,7 @@ Namespace Sound
                 ' silence. For example, 1200 returned samples get 400 samples of silence.
                 If SilenceToAdd > 0 Then
                     Dim SilenceData() As Short = Sound.Renderer.GetSilence(SilenceToAdd)
-                    Data = Globals.ConcatArray(Data, SilenceData)
+                    Data = SMME.Globals.ConcatArray(Data, SilenceData)
                     Me.PlayingNote = Nothing
                 End If
             End If
@@ -176,7 +176,7 @@ Namespace Sound
         Private disposedValue As Boolean = False        ' To detect redundant calls
 
         Protected Overridable Sub Dispose(ByVal disposing As Boolean)
-            Globals.DOCL("PlaybackManager.Dispose(" & disposing.ToString & ")", TraceCategories.Playback)
+            SMME.Globals.DOCL("PlaybackManager.Dispose(" & disposing.ToString & ")", TraceCategories.Playback)
             ' The renderer is released only on an explicit Dispose. A call with disposing False
             ' only marks the object disposed.
             If Not Me.disposedValue Then
@@ -197,7 +197,7 @@ Namespace Sound
 #End Region
 
         Private Sub MyDispose()
-            Globals.DOCL("PlaybackManager.MyDispose", TraceCategories.Playback)
+            SMME.Globals.DOCL("PlaybackManager.MyDispose", TraceCategories.Playback)
             ' Skips a renderer that Init never created or that is already disposed.
             If Not Me.Renderer Is Nothing AndAlso Not Me.Renderer.Disposed Then
                 Me.Renderer.Dispose()

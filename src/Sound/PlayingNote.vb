@@ -91,7 +91,7 @@ Public Class PlayingNote
         Dim DataStart As Integer = SamplesRead
         SamplesRead += DataLength
 
-        Return Globals.SubArray(WaveData, DataStart, DataLength)
+        Return SMME.Globals.SubArray(WaveData, DataStart, DataLength)
     End Function
     ''' <summary>
     ''' Release and finished offsets are measured from this timestamp.
@@ -120,9 +120,9 @@ Public Class PlayingNote
                                 If NoteAge < .Attack Then
                                     Return New EnvelopeState With {.Phase = EnvelopePhases.Attack, .Offset = NoteAge}
                                 ElseIf NoteAge < .SustainPoint Then
-                                    Return New EnvelopeState With {.Phase = EnvelopePhases.Decay, .Offset = NoteAge - .Attack}
+                                    Return New EnvelopeState With {.Phase = EnvelopePhases.Decay, .Offset = NoteAge - InstrumentNote.ADSR.Attack}
                                 Else 'age >= SustainPoint
-                                    Return New EnvelopeState With {.Phase = EnvelopePhases.Sustain, .Offset = NoteAge - .SustainPoint}
+                                    Return New EnvelopeState With {.Phase = EnvelopePhases.Sustain, .Offset = NoteAge - InstrumentNote.ADSR.SustainPoint}
                                 End If
                             Else 'not note on
                                 ' Relies on NoteOffTime, which NoteOff sets together with clearing
@@ -131,7 +131,7 @@ Public Class PlayingNote
                                 If PostOff < .Release Then
                                     Return New EnvelopeState With {.Phase = EnvelopePhases.Release, .Offset = PostOff}
                                 Else 'PostOff >= .Release
-                                    Return New EnvelopeState With {.Phase = EnvelopePhases.Finished, .Offset = PostOff - .Release}
+                                    Return New EnvelopeState With {.Phase = EnvelopePhases.Finished, .Offset = PostOff - InstrumentNote.ADSR.Release}
                                 End If
                             End If
                         End With

@@ -57,7 +57,7 @@ Public Module TestingModule
 
     DOCL("=== CREATING NEW PROJECT ===", TraceCategories.Testing)
     DOCL("", TraceCategories.Testing)
-    Dim Proj As Project.SmmeProject = Project.SmmeProject.NewProject(GlobalConfig.BaseRomPath)
+    Dim Proj As Project.Project = Project.Project.NewProject(GlobalConfig.BaseRomPath)
     DOCL("", TraceCategories.Testing)
 
     DOCL("=== SAVING PROJECT ===", TraceCategories.Testing)
@@ -69,7 +69,7 @@ Public Module TestingModule
 
     DOCL("=== OPENING PROJECT ===", TraceCategories.Testing)
     DOCL("", TraceCategories.Testing)
-    Dim Proj2 As Project.SmmeProject = Project.SmmeProject.OpenProject("TestProj.SmmeProj")
+    Dim Proj2 As Project.Project = Project.Project.OpenProject("TestProj.SmmeProj")
     DOCL("", TraceCategories.Testing)
 
     DOCL("=== DONE ===", TraceCategories.Testing)
@@ -282,7 +282,7 @@ Public Module TestingModule
   ''' each starting where the previous one's CalcedRomLength ends. Example: lengths 0x400 and 0x200
   ''' from offset X place them at X and X+0x400.
   ''' </summary>
-  Sub NonCommonProjectToIpsFile(ByVal Project As Project.SmmeProject, ByVal IpsPath As String)
+  Sub NonCommonProjectToIpsFile(ByVal Project As Project.Project, ByVal IpsPath As String)
     Dim NSPCList As New List(Of NSPC.NspcData)
     Dim CurrentOffset As UInteger = SM.NonCommonData_FirstOffset
 
@@ -306,7 +306,7 @@ Public Module TestingModule
   ''' Works like NonCommonProjectToIpsFile, but starts at collection 2 and uses the SkipTitle
   ''' offsets and pointer count.
   ''' </summary>
-  Sub NonCommonProjectToIpsFile_SkipTitle(ByVal Project As Project.SmmeProject, ByVal IpsPath As String)
+  Sub NonCommonProjectToIpsFile_SkipTitle(ByVal Project As Project.Project, ByVal IpsPath As String)
     Dim NSPCList As New List(Of NSPC.NspcData)
     Dim CurrentOffset As UInteger = SM.NonCommonData_FirstOffset_SkipTitle
 
@@ -422,11 +422,11 @@ Public Module TestingModule
     MsgBox(DisasmStr)
   End Sub
 
-  Sub TestReindexing(ByVal Project As Project.SmmeProject)
+  Sub TestReindexing(ByVal Project As Project.Project)
     Project.ReindexAllItems()
   End Sub
 
-  Sub TestProjectDeepCopy(ByVal Project As Project.SmmeProject)
+  Sub TestProjectDeepCopy(ByVal Project As Project.Project)
     Dim NewProj = Project.MakeDeepCopy2()
     NewProj.SaveProject("C:\Users\DevUser\My SMME Projects\copytest.SmmeProj")
   End Sub
@@ -436,7 +436,7 @@ Public Module TestingModule
   ''' collection, song, instrument and sound file, then puts it on the clipboard, which needs an STA
   ''' thread.
   ''' </summary>
-  Sub MakeNamingCode(ByVal prj As Project.SmmeProject)
+  Sub MakeNamingCode(ByVal prj As Project.Project)
     Dim ColNames As New List(Of String)
     Dim ColAddrs As New List(Of UInteger)
 
@@ -603,7 +603,7 @@ Public Module TestingModule
   ''' Emits the same data as MakeNamingCode without regions, in sound, instrument, song order, and
   ''' with no collection entries.
   ''' </summary>
-  Sub MakeNamingCode_Old(ByVal prj As Project.SmmeProject)
+  Sub MakeNamingCode_Old(ByVal prj As Project.Project)
     Dim ColNames As New List(Of String)
     Dim ColAddrs As New List(Of UInteger)
 
@@ -734,7 +734,7 @@ Public Module TestingModule
   ''' instruments without a sound file keep their names. Example: three instruments on "Kick
   ''' [sound]" end up "Kick 1", "Kick 2", "Kick 3".
   ''' </summary>
-  Sub MakeInstrumentNames(ByVal prj As Project.SmmeProject)
+  Sub MakeInstrumentNames(ByVal prj As Project.Project)
     Dim DupeDict As Dictionary(Of String, Integer)
     Dim UniqueDict As Dictionary(Of String, Project.Instrument)
     Dim BaseName As String

@@ -882,11 +882,11 @@ Public Class Compressor
         ' one. This keeps occurrences from overlapping.
         For Each key In HugeQuickTable.Keys.ToArray
             Dim LastAddress As Integer = -8
-            For Each val In HugeQuickTable(key).ToArray
-                If (val - LastAddress) < 8 Then
-                    HugeQuickTable(key).Remove(val)
+            For Each Addr In HugeQuickTable(key).ToArray
+                If (Addr - LastAddress) < 8 Then
+                    HugeQuickTable(key).Remove(Addr)
                 Else
-                    LastAddress = val
+                    LastAddress = Addr
                 End If
             Next
         Next
