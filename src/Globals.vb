@@ -1026,6 +1026,7 @@ Public Module Globals
                     Result.Append("Target: " & Current.TargetSite.Name)
                 End If
                 If Not String.IsNullOrEmpty(Current.StackTrace) Then
+                    Result.AppendLine()
                     Result.AppendLine("Stack:")
                     Result.Append(Current.StackTrace)
                 End If

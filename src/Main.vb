@@ -40,9 +40,13 @@ Public Module Main
             ' begin initializing the main form
             Dim form = New frmSmme
 
+            ' An exception thrown inside the message loop (in Load or an event handler) is
+            ' otherwise handled there (Mono prints it and exits); rethrown, it leaves
+            ' Application.Run for the Catch below.
+            AddHandler Application.ThreadException, Sub(sender, e) Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.Exception).Throw()
 
             ' Blocks until the main form closes; everything below runs only after that.
-            Application.Run(New frmSmme)
+            Application.Run(form)
 
 
             ' if we reach this point then frmSMME is about to close; if there are any secondary 

@@ -1,7 +1,8 @@
 ' Stand-in for the sound device behind NAudio's WaveOut, which calls winmm.dll and so cannot run
 ' where winmm is missing (Mono). It implements NAudio's IWavePlayer and IWavePosition and consumes
 ' the wave provider in real time on a thread of its own, without making a sound. PlaybackStopped is
-' raised on that thread when the provider runs out or Stop is called.
+' raised when the provider runs out or Stop is called; like WaveOut, it is posted to the
+' SynchronizationContext of the thread that created the device (the UI thread), if it had one.
 Namespace Stubs
     Public Class SoundDevice
         Implements NAudio.Wave.IWavePlayer, NAudio.Wave.IWavePosition
@@ -14,6 +15,7 @@ Namespace Stubs
         Private Source As NAudio.Wave.IWaveProvider
         Private PlayedBytes As Long
         Private PlaybackThread As Threading.Thread
+        Private ReadOnly SyncContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
 
         Public ReadOnly Property OutputWaveFormat As NAudio.Wave.WaveFormat Implements NAudio.Wave.IWavePosition.OutputWaveFormat
             Get
@@ -65,7 +67,15 @@ Namespace Stubs
                 If Wait > 0 Then Threading.Thread.Sleep(CInt(Wait))
                 PlayedBytes += Count
             Loop
-            If PlaybackState = NAudio.Wave.PlaybackState.Stopped Then RaiseEvent PlaybackStopped(Me, New NAudio.Wave.StoppedEventArgs)
+            If PlaybackState = NAudio.Wave.PlaybackState.Stopped Then
+                Dim Handler = PlaybackStoppedEvent
+                If Handler Is Nothing Then Return
+                If SyncContext Is Nothing Then
+                    Handler(Me, New NAudio.Wave.StoppedEventArgs)
+                Else
+                    SyncContext.Post(Sub() Handler(Me, New NAudio.Wave.StoppedEventArgs), Nothing)
+                End If
+            End If
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

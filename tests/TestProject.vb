@@ -1,3 +1,6 @@
+' Forms from test classes running side by side crash Mono's font code, so the tests run one by one.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A project built by Project.NewProject from the synthetic ROM (behind the base-ROM check, which
 ''' refuses that ROM). Each call builds a fresh one; RomPath is the ROM file it came from.

@@ -46,7 +46,7 @@ Public Class AsyncExportIps
 
     Protected Overrides Sub StartWork()
         'Gather Deltas
-        Dim ExportDeltas() As NspcExport.Delta = ProjectObject.ToExportDeltas(Project.Project.GetCurrentExportOptions(), _
+        Dim ExportDeltas() As NspcExport.Delta = ProjectObject.ToExportDeltas(Options, _
             StatusCallback, SubStatusCallback)
         ' Nothing means delta creation failed, so the job stops before any patch file is written.
         If ExportDeltas Is Nothing Then

@@ -105,15 +105,24 @@ Public MustInherit Class AsyncWorker
         RaiseEvent SubUpdate(Me, New UpdateArgs(Text))
     End Sub
 
+    ''' <summary>The exception that ended StartWork when State is Failed, else Nothing.</summary>
+    Public ReadOnly Property FailedException As Exception
+        Get
+            Return _FailedException
+        End Get
+    End Property
+    Private _FailedException As Exception
+
     Private Sub ThreadProc()
-        ' Only WorkFailedException marks the worker Failed. Any other exception is not caught here
-        ' and leaves State at Running.
+        ' Any exception from StartWork marks the worker Failed and is kept in FailedException, so
+        ' it never ends the program from this thread.
         Try
             StartWork()
             OnCompleted()
         Catch ex As ThreadAbortException
             OnCancelled()
-        Catch ex As WorkFailedException
+        Catch ex As Exception
+            _FailedException = ex
             OnFailed()
         End Try
     End Sub

@@ -19,7 +19,7 @@ Public Class NativeMethods
     Friend Shared Sub SendMessage_Imp(ByVal hWnd As IntPtr, ByVal msg As UInteger, ByVal wParam As UInteger, ByVal lParam As UInteger)
     End Sub
 
-    <DllImport("user32.dll")> _
+    <DllImport("user32.dll", EntryPoint:="SwitchToThisWindow")> _
     Friend Shared Sub SwitchToThisWindow_Imp(ByVal hWnd As IntPtr, ByVal fAltTab As Boolean)
     End Sub
 

@@ -433,6 +433,7 @@ Namespace Configuration
                 newConfig.Setting(Key) = Values(Key)
             Next
             newConfig.IsDirty = Me.IsDirty
+            newConfig.IsLoaded = True
 
             Return newConfig
         End Function

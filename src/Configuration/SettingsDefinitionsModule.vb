@@ -40,6 +40,13 @@ Namespace Configuration
                         "General",
                         False
                         ),
+            New Setting("UpdateCheckUrl",
+                        Setting.SettingTypes.String,
+                        "Update Check Address",
+                        "Address of the version file read when checking for updates",
+                        "General",
+                        "https://downloads.example/SMME-Binaries/main/version.txt"
+                        ),
             New Setting("PatternOverlap",
                         Setting.SettingTypes.Boolean,
                         "Allow Overlap",

@@ -25,8 +25,13 @@ Namespace Controls
         End Sub
 
         Private Sub MyNew(ByVal Path As String)
-            Me.Handle = SMME.Common.NativeMethods.LoadCursorFromFile(Path)
-            Me.Cursor = New Cursor(Me.Handle)
+            Try
+                Me.Handle = SMME.Common.NativeMethods.LoadCursorFromFile(Path)
+                Me.Cursor = New Cursor(Me.Handle)
+            Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+                ' Without user32 (e.g. under Mono) the managed loader reads the same file.
+                Me.Cursor = New Cursor(Path)
+            End Try
         End Sub
 
         Public Sub TestFinalize()

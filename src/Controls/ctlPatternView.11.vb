@@ -84,6 +84,17 @@ Partial Public Class ctlPatternView
     Public Property PlayingNoteColors As NoteColors
 
     Private Sub Init_FontsColors()
+        SelectedColor = Color.Orange
+        PlayingColor = Color.Gold
+        ChannelColor0 = Color.RoyalBlue
+        ChannelColor1 = Color.SeaGreen
+        ChannelColor2 = Color.Firebrick
+        ChannelColor3 = Color.DarkOrchid
+        ChannelColor4 = Color.Teal
+        ChannelColor5 = Color.Chocolate
+        ChannelColor6 = Color.OliveDrab
+        ChannelColor7 = Color.SteelBlue
+
         Me.SelectedNoteColors = New NoteColors(SelectedColor)
         Me.PlayingNoteColors = New NoteColors(PlayingColor)
 

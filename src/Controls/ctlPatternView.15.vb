@@ -345,7 +345,12 @@ Partial Public Class ctlPatternView
             ' DestinationInvert ignores the screen source and inverts the pixels already painted
             ' in PlaybackMarkerRect. The marker therefore has to be drawn after the notes and
             ' grid, or it would invert an unfinished picture.
-            g.CopyFromScreen(PlaybackMarkerRect.Location, PlaybackMarkerRect.Location, PlaybackMarkerRect.Size, CopyPixelOperation.DestinationInvert)
+            ' Mono's X11 graphics have no raster operations, so there the marker is filled instead.
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                g.CopyFromScreen(PlaybackMarkerRect.Location, PlaybackMarkerRect.Location, PlaybackMarkerRect.Size, CopyPixelOperation.DestinationInvert)
+            Else
+                g.FillRectangle(Brushes.Black, PlaybackMarkerRect)
+            End If
             g.ResetClip()
         End If
 
@@ -369,11 +374,23 @@ Partial Public Class ctlPatternView
     ''' <summary>
     ''' Sets up brushes for painting
     ''' </summary>
-    ''' <remarks>
-    ''' Not currently needed
-    ''' </remarks>
     Private Sub Init_Paint()
-
+        RollBgBrush = New SolidBrush(Color.White)
+        NoteGridPen = New Pen(Color.Gainsboro)
+        TimeGridMinorPen = New Pen(Color.LightGray)
+        TimeGridMajorPen = New Pen(Color.DarkGray)
+        ComponentBorderPen = New Pen(SystemColors.ControlDark)
+        UnusedFillBrush = New SolidBrush(SystemColors.Control)
+        SelectionBrush = New SolidBrush(Color.FromArgb(64, SystemColors.Highlight))
+        SelectionBorderPen = New Pen(SystemColors.Highlight)
+        NoteBeingPlayedShadingBrush = New SolidBrush(Color.FromArgb(64, Color.Gold))
+        NoteLabelBrush = New SolidBrush(SystemColors.ControlText)
+        TimeLabelBrush = New SolidBrush(SystemColors.ControlText)
+        CursorLinePen = New Pen(Color.Gray)
+        NoteLabelFont = New Font(SystemFonts.DialogFont.FontFamily.Name, 9, GraphicsUnit.Pixel)
+        NoteTextFont = NoteLabelFont
+        TimeLabelFont = NoteLabelFont
+        EventModeButtonFont = NoteLabelFont
     End Sub
 
 #Region "Note Paint Utilities"
@@ -864,6 +881,10 @@ Partial Public Class ctlPatternView
 
         'Set the ticks per measure to be the same as the sheet.
         TicksPerMeasure = Pattern.SheetTicksPerMeasure
+        ' Init_Data ran before the sheet's measure was known: new notes and events start one
+        ' minor grid division of this sheet long.
+        LastNoteLength = TimeGridMinorTicks
+        LastEventLength = TimeGridMinorTicks
 
         'Find the highest and lowest notes and set the range of the roll to include all notes by default.
         CheckNoteRange()

@@ -226,7 +226,7 @@ Partial Public Class ctlPatternView
 
             ' After StopPlayback, IsPlaying is False, so GetPlayedNote below returns Nothing and
             ' the highlight is cleared.
-            If PlaybackMarkerTime > ProjectPattern.Sheet(True) Then
+            If PlaybackMarkerTime > ProjectPattern.Sheet.Length(True) Then
                 StopPlayback()
             End If
 

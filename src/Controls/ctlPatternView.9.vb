@@ -495,6 +495,9 @@ Namespace Controls
         Public Sub Init_EventViewModeMenu()
             With ctxEventViewMode
                 .Items.Clear()
+                ' ColorEventViewMenuItems sets modes with data in bold.
+                EventViewMenuFontNormal = .Font
+                EventViewMenuFontBold = New Font(.Font, FontStyle.Bold)
 
                 Dim mi As ToolStripMenuItem
                 ' Builds one item per mode value from 0 to 21, in order. The EventViewMode setter

@@ -379,11 +379,11 @@ Namespace Controls
         Private Const MaxZoom As Double = 8 'changing this while running could introduce bugs
         Private Const MinZoom As Double = 0.25
         ''' <summary>Array of pre-set zoom levels.</summary>
-        Private ZoomLevels() As Double
+        Private ZoomLevels() As Double = {MinZoom, 0.5, 1, 2, 4, MaxZoom}
         Private IsInited As Boolean 'change this to a DateTime if you need to cache it
         Public Event Load As LoadEventHandler
         Public Event PatternLoaded As PatternLoadedEventHandler
-        Private _ZoomLevel As Double 'Temporarily kept in this scope.
+        Private _ZoomLevel As Double = 1 'Temporarily kept in this scope.
         Private _NotePropertiesForm As frmNoteProperties
         Dim _ReadOnlyMode As Boolean
         Private _Dirty As Boolean

@@ -37,7 +37,8 @@ Public Class ctlSoundFileView
     Private StopSignal As Boolean = False
 
     'debug stuff
-    Private pbdebug1 As List(Of String)
+    ' Written by the UI thread and the cursor thread, so it is a synchronized list.
+    Private pbdebug1 As ArrayList
 
 #End Region
 
@@ -357,7 +358,7 @@ Public Class ctlSoundFileView
     End Sub
 
     Private Sub PlayWave()
-        pbdebug1 = New List(Of String)
+        pbdebug1 = ArrayList.Synchronized(New ArrayList)
         pbdebug1.Add("ENTER PlayWave()")
         If SoundFile Is Nothing Then Exit Sub
         If Not IsLoaded Then Exit Sub
@@ -478,13 +479,19 @@ Public Class ctlSoundFileView
         ' The general catch also ends the loop when FreePlayerWaveStream has set PlayerOutput to
         ' Nothing.
         Try
+            ' Invalidate is not safe off the UI thread under Mono, so the cursor is moved there,
+            ' once per change.
+            Dim ShownSample As Integer = -1
             Do
                 Dim p As Long = CType(PlayerOutput, IWavePosition).GetPosition
                 ' GetPosition counts bytes; at 16-bit mono each sample is 2 bytes, and PitchRatio
                 ' maps played samples back to source samples. A shift of 12 gives ratio 2, so 1000
                 ' bytes played puts the cursor at sample 1000.
                 Dim ap As Int32 = Math.Floor(p * PitchRatio / 2)
-                WaveView.PlaybackSample = ap
+                If ap <> ShownSample Then
+                    ShownSample = ap
+                    WaveView.BeginInvoke(Sub() WaveView.PlaybackSample = ap)
+                End If
                 pbdebug1.Add(String.Format("p:{0} ap:{1}", p, ap))
                 If PlayerOutput.PlaybackState <> Wave.PlaybackState.Playing Then
                     pbdebug1.Add("PlaybackState NOT Playing")
@@ -499,7 +506,7 @@ Public Class ctlSoundFileView
             Loop
             ' The cursor is cleared only on a full stop, not on a pause.
             If PlayerOutput.PlaybackState = Wave.PlaybackState.Stopped Then
-                WaveView.PlaybackSample = -1
+                WaveView.BeginInvoke(Sub() WaveView.PlaybackSample = -1)
             End If
         Catch ex As Threading.ThreadAbortException
             pbdebug1.Add("ThreadAbortException")

@@ -762,7 +762,7 @@ Namespace Forms
                 System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
                 Dim VersionStr As String
                 Dim DownloadUrl As String
-                Dim VersionFileUrl As String = "https://downloads.example/SMME-Binaries/main/version.txt"
+                Dim VersionFileUrl As String = GlobalConfig("UpdateCheckUrl")
                 Dim VersionFileContents As String
                 Using WC As New Net.WebClient
                     VersionFileContents = WC.DownloadString(VersionFileUrl)
@@ -1678,7 +1678,11 @@ Namespace Forms
         Public Sub cmdHelpContents()
             ' A running help viewer is brought to the front instead of being started again. A
             ' relative file name is resolved against the current working directory.
-            If HelpProcess Is Nothing OrElse HelpProcess.HasExited Then
+            ' Mono's shell start does not hand a document to the desktop's handler, so outside
+            ' Windows the file goes to xdg-open, the system's handler; that viewer is not tracked.
+            If Environment.OSVersion.Platform <> PlatformID.Win32NT Then
+                Process.Start("xdg-open", "SMME.chm")
+            ElseIf HelpProcess Is Nothing OrElse HelpProcess.HasExited Then
                 HelpProcess = Process.Start("SMME.chm")
             Else
                 Win32.SwitchToThisWindow(HelpProcess.MainWindowHandle, True)

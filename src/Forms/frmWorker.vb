@@ -22,7 +22,8 @@ Public Class frmWorker
 
     ''' <summary>
     ''' Returns True only when the dialog closes with OK, which only the Completed handler sets;
-    ''' user cancel or any other close gives False.
+    ''' user cancel or any other close gives False. A failed worker's exception is thrown on to the
+    ''' caller, which shows its message.
     ''' </summary>
     Public Overloads Shared Function Go(ByVal ParentForm As Form, ByVal Worker As AsyncWorker) As Boolean
         Using frm As New frmWorker()
@@ -30,12 +31,17 @@ Public Class frmWorker
             Select Case frm.ShowDialog(ParentForm)
                 Case Windows.Forms.DialogResult.OK : Return True
             End Select
+            If Worker.State = AsyncWorker.WorkerStates.Failed Then Throw Worker.FailedException
             Return False
         End Using
     End Function
 
     Private Sub _Worker_Cancelled() Handles _Worker.Cancelled
 
+    End Sub
+
+    Private Sub _Worker_Failed() Handles _Worker.Failed
+        CloseMe()
     End Sub
 
     ''' <summary>

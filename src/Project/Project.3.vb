@@ -302,11 +302,11 @@ Namespace Project
             NewSheet.ChildDict.Add(NewPat.Name, NewPat)
 
             'Add events
-            NewPat.AddEvent(0, 0, EventTypes.EchoSources, 2)
+            NewPat.AddEvent(0, 0, EventTypes.EchoSources, 2, 0, 0)
             NewPat.AddEvent(0, 0, EventTypes.SongVolume, 255)
             NewPat.AddEvent(0, 0, EventTypes.Tempo, 0, 10, 10)
             NewPat.AddEvent(0, 0, EventTypes.PercussionBase, 2, 10, 0)
-            NewPat.AddEvent(0, 0, EventTypes.EchoFadeIn, 39)
+            NewPat.AddEvent(0, 0, EventTypes.EchoFadeIn, 39, 0, 0)
             NewPat.AddEvent(0, 0, EventTypes.ReleaseRateSust, 0)
             NewPat.AddEvent(0, 0, EventTypes.NoteVolume, Volume)
             NewPat.AddEvent(0, 0, EventTypes.SetInstrument, NewInst)

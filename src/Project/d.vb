@@ -570,7 +570,7 @@ Namespace Project
                 ShouldExport = ((I <> 0) AndAlso Me.Collections(I).ShouldExport)
 
                 If ShouldExport Then
-                    NewData = Me.Collections(I).ToNspcData(BaseSourceOffset, -1, False, SubStatus)
+                    NewData = Me.Collections(I).ToNspcData(BaseSourceOffset, -1, Options.SkipBlockLengthChecks, SubStatus)
                 Else
                     BaseSmRom = New SM.SmRom(Me.BaseRomPath)
                     NewData = Converter.ToNspcDataByIndex(BaseSmRom, I)

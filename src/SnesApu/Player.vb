@@ -3,7 +3,7 @@ Namespace SnesApu
     ''' Plays an SPC file image, as Converter.ToSpcMemFile builds it, on a background thread.
     ''' PlayedSampleCounter counts the 32 kHz samples played since the last LoadSPC or Reset.
     ''' Playback runs until Stop, Unload or the next LoadSPC; PlaybackEnded is then raised on the
-    ''' playback thread.
+    ''' playback thread while the caller waits for it, so a handler must not wait for the UI thread.
     ''' </summary>
     Public Class Player
         ''' <summary>
