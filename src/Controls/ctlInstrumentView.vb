@@ -561,12 +561,12 @@ Public Class ctlInstrumentView
                 End If
             End If
         End If
-        If Me.IsLoadingInstrument Then
+        ' While loading, tbLevel still shows the previous instrument's level; LoadInstrument sets it
+        ' from this instrument next, so the level is only taken from it when the user switches mode.
+        If Not Me.IsLoadingInstrument Then
             ' VB's / is floating-point division, so Floor truncates to whole levels. For example,
             ' 127 / 4 = 31.75 gives 31. With tbLevel's maximum of 127 the result always fits in a
             ' Byte.
-            Me.Instrument.GainLevel = CByte(Math.Floor(Me.tbLevel.Value / Me.GainDivisor))
-        Else
             Me.Instrument.SetGainLevel(CByte(Math.Floor(Me.tbLevel.Value / Me.GainDivisor)))
         End If
 

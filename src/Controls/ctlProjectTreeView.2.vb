@@ -610,8 +610,8 @@ Namespace Controls
 
             If Item Is Nothing Then Exit Sub
 
-            ' Only Project, Collection and Song items can be refreshed. Folder items and every
-            ' other type throw NotImplementedException, so callers must not pass them.
+            ' Folder items and unknown types throw NotImplementedException, so callers must not
+            ' pass them.
             Select Case Item.ItemType
                 Case SMME.Project.ProjectItemTypes.Project
                     ' The item itself is not used. The whole tree is rebuilt from the current
@@ -621,6 +621,17 @@ Namespace Controls
                     Me.RefreshCollectionTree(DirectCast(Item, Project.Collection), Expand)
                 Case SMME.Project.ProjectItemTypes.Song
                     Me.RefreshSongTree(DirectCast(Item, Project.Song), Expand)
+                Case SMME.Project.ProjectItemTypes.Sheet
+                    ' A reverted sheet holds new pattern objects, so its pattern nodes are rebuilt.
+                    If Item.TreeViewItem Is Nothing Then Exit Sub
+                    ApplyCreationFlag(Item.TreeViewItem, Item.Creation)
+                    Item.TreeViewItem.Nodes.Clear()
+                    Me.AddPatternsToSheet(Item.TreeViewItem, DirectCast(Item, Project.Sheet).Patterns, Expand)
+                Case SMME.Project.ProjectItemTypes.Pattern, SMME.Project.ProjectItemTypes.Instrument, SMME.Project.ProjectItemTypes.SoundFile
+                    ' These nodes have no children: only their text and flag follow the item.
+                    If Item.TreeViewItem Is Nothing Then Exit Sub
+                    Item.TreeViewItem.Text = Item.Name
+                    ApplyCreationFlag(Item.TreeViewItem, Item.Creation)
                 Case SMME.Project.ProjectItemTypes.SongsFolder
                     Throw New NotImplementedException()
                 Case SMME.Project.ProjectItemTypes.InstrumentsFolder

@@ -185,8 +185,13 @@ Partial Public Class ctlProjectTreeView
     End Sub
 
     Public Sub RevertItems(ByVal Items As ProjectItem())
+        Dim Reverted As New List(Of ProjectItem)
         For Each Item As ProjectItem In Items
+            ' Reverting an item rebuilds all of its descendants from the base ROM, so a descendant
+            ' listed after it (its old object, no longer in the tree) is not reverted again.
+            If Reverted.Any(Function(r) Item.FullItemPath.StartsWith(r.FullItemPath & "")) Then Continue For
             RevertItem(Item)
+            Reverted.Add(Item)
         Next
     End Sub
 
@@ -614,7 +619,7 @@ Partial Public Class ctlProjectTreeView
                 Dim OtherSheet As Project.Sheet = DirectCast(GetProjectItemFromNode(Node.PrevNode), Project.Sheet)
                 If Not IsObjectExactTypeOrInheritedFromType(Of Project.Sheet)(OtherSheet) Then Exit Sub
 
-                Sheet.Collection.SwapChildOrder(Sheet, OtherSheet)
+                Sheet.Song.SwapChildOrder(Sheet, OtherSheet)
 
                 ' Switch node placement
                 Dim origNodeIndex = Node.Index
@@ -684,7 +689,7 @@ Partial Public Class ctlProjectTreeView
                 Dim OtherSheet As Project.Sheet = DirectCast(GetProjectItemFromNode(Node.NextNode), Project.Sheet)
                 If Not IsObjectExactTypeOrInheritedFromType(Of Project.Sheet)(OtherSheet) Then Exit Sub
 
-                Sheet.Collection.SwapChildOrder(Sheet, OtherSheet)
+                Sheet.Song.SwapChildOrder(Sheet, OtherSheet)
 
                 ' Switch node placement
                 Dim origNodeIndex = Node.Index

@@ -332,6 +332,9 @@ Namespace Forms
                     If Not SaveProject(sfd.FileName) Then
                         Throw New Exception("Error saving project")
                     End If
+                Else
+                    ' Nothing was saved: the unsaved-changes prompt must not go on to close.
+                    Return False
                 End If
             End Using
             Return True

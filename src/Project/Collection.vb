@@ -1081,6 +1081,9 @@ Public Class Collection
             Exit Sub
         End If
         Me.ChildDict.Add(Instrument.Name, Instrument)
+        ' The copy is a new instrument and needs its own id, as AddNewInstrument gives one: a
+        ' project file with an instrument lacking an id cannot be opened.
+        Project.AssignIdToInstrument(Instrument)
         Project.RaiseItemAdded(Me, Instrument, True)
     End Sub
     ''' <summary>

@@ -871,8 +871,9 @@ Public MustInherit Class ProjectItem
 
     ''' <summary>
     ''' Children are rebuilt as fresh deep copies of the base item's children, so the reverted item
-    ''' shares no child objects with the base project. ShallowCopyFrom covers this item's own
-    ''' fields.
+    ''' shares no child objects with the base project. ShallowCopyFrom then covers this item's own
+    ''' fields; it runs once the children are in place, since a song maps its sequence onto its
+    ''' own sheets.
     ''' </summary>
     Private Sub DeepCopyFromBaseItem()
         ChildDict.Clear()
@@ -883,12 +884,12 @@ Public MustInherit Class ProjectItem
             Exit Sub
         End If
 
-        ShallowCopyFrom(BaseItem)
-
         For Each BaseItm As ProjectItem In BaseItem.Children
             Dim NewChild As ProjectItem = GetDeepCopyOfBaseItem(BaseItm, Me)
             ChildDict.Add(NewChild.Name, NewChild)
         Next
+
+        ShallowCopyFrom(BaseItem)
 
         ' Set last and through the setter, so every subclass that can be reverted must list
         ' Unmodified in ValidCreationTypes or this throws.
@@ -911,6 +912,8 @@ Public MustInherit Class ProjectItem
             Dim NewChild As ProjectItem = GetDeepCopyOfBaseItem(BaseChild, NewItem)
             NewItem.ChildDict.Add(NewChild.Name, NewChild)
         Next
+        ' MakeDeepCopy leaves a song's sequence empty: it is mapped onto the copied sheets here.
+        NewItem.ShallowCopyFrom(BaseItem)
 
         NewItem.Creation = ProjectItemCreationTypes.Unmodified
 

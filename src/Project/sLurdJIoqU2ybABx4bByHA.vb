@@ -474,6 +474,12 @@ Public Class Instrument
         PitchMultMinor = c.PitchMultMinor
         SoundFileFileIndex = c.SoundFileFileIndex
         NspcIndex = c.NspcIndex
+        ' The base item's sound file belongs to the base project: the one in its place in this
+        ' project is linked instead.
+        If c.SoundFile IsNot Nothing AndAlso Project IsNot Nothing Then
+            Dim sf = Project.Collections(c.SoundFile.Collection.CollectionIndex).SoundFiles.FirstOrDefault(Function(s) s.OriginalName = c.SoundFile.OriginalName)
+            If sf IsNot Nothing Then SoundFile = sf
+        End If
     End Sub
 
     ''' <summary>
