@@ -524,16 +524,22 @@ Partial Public Class ctlProjectTreeView
     ''' <param name="AutoPlay"> Determines whether or not to automatically play the SPC in the player specified in the config. </param>
     ''' <remarks> This method checks if the song is part of the common collection. For the most part, such songs will not export correctly. </remarks>
     Public Sub ExportSpcFile(ByVal sng As Project.Song, ByVal SavePath As String, Optional ByVal AutoPlay As Boolean = False)
-        'Check for common collection
-        If sng.IsCommonItem Then
-            sng.ExportSpcFile_Common(SavePath)
-        Else
-            If CBool(GlobalConfig("ExportAutoEvents")) Then
-                sng.ExportSpcFile_AutoEvents(SavePath)
+        ' A failed export (e.g. a collection too large) shows its message and plays nothing.
+        Try
+            'Check for common collection
+            If sng.IsCommonItem Then
+                sng.ExportSpcFile_Common(SavePath)
             Else
-                sng.ExportSpcFile(SavePath)
+                If CBool(GlobalConfig("ExportAutoEvents")) Then
+                    sng.ExportSpcFile_AutoEvents(SavePath)
+                Else
+                    sng.ExportSpcFile(SavePath)
+                End If
             End If
-        End If
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Error Exporting SPC")
+            Return
+        End Try
 
         'Play
         If AutoPlay Then PlaySpcFile(SavePath)
