@@ -417,7 +417,9 @@ Namespace Controls
             'Clear all nodes and remove the project node reference
             ProjectNode = Nothing
             ' Clearing detaches the old nodes. Items keep their old TreeViewItem until the loop
-            ' below reassigns it.
+            ' below reassigns it. Mono keeps a cleared node selected (its FullPath then throws, as
+            ' on Exit after Close), so the selection is dropped first.
+            tvProjectTree.SelectedNode = Nothing
             tvProjectTree.Nodes.Clear()
 
             'If there's no project, stop here.

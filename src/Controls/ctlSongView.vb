@@ -267,6 +267,10 @@ Public Class ctlSongView
     End Sub
 
     Private Sub RefreshNames()
+        ' Under Mono a list item's width is laid out when items are added or an update ends, not
+        ' when its text changes, so the longer names would be cut off ("(loop)" hidden) without
+        ' this update.
+        lvPlaylist.BeginUpdate()
         For i As Integer = 0 To lvPlaylist.Items.Count - 1
             Dim lvi As ListViewItem = lvPlaylist.Items(i)
             Dim seqi As SequenceItem = CType(lvi.Tag, SequenceItem)
@@ -281,6 +285,7 @@ Public Class ctlSongView
             lvi.Name = item_name
             lvi.SubItems(0).Text = item_name
         Next
+        lvPlaylist.EndUpdate()
     End Sub
 
     Private Sub SetLoop(ByVal index As Integer)
