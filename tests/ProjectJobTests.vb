@@ -165,6 +165,9 @@ Public Class ProjectJobTests
                 Assert.True(f.ActiveView.Visible)
             Next
             Tree(f).SelectedNode = P.TreeViewItem
+            Find(Of TextBox)(f, "txtName").Text = "A\B"              ' '\' is the path separator
+            Answering(Sub() SendKeysTo(Find(Of TextBox)(f, "txtName"), Keys.Enter), "OK")
+            Assert.Equal(P.Name, Find(Of TextBox)(f, "txtName").Text)
             Find(Of TextBox)(f, "txtName").Text = "Mine"
             SendKeysTo(Find(Of TextBox)(f, "txtName"), Keys.Enter)
             Find(Of TextBox)(f, "txtAuthor").Text = "Me"
@@ -185,17 +188,22 @@ Public Class ProjectJobTests
         Dim d = TempDir()
         Try
             Dim Path = IO.Path.Combine(d, "Song Pack.SmmeProj")
+            Tree(f).SelectedNode = f.Project.TreeViewItem
+            Find(Of TextBox)(f, "txtNotes").Text = "Typed"             ' saving takes what the view holds
             Answering(Sub() MenuClick(f, "miFileSave"), FilePath(Path))   ' a new project: Save As
             Assert.True(IO.File.Exists(Path))
+            Assert.Equal("Typed", f.Project.Notes)
             Assert.False(f.Project.IsNew)
             Assert.Equal("Song Pack", f.Project.Name)         ' a new project takes the file's name
             Assert.Equal("Song Pack", f.Project.TreeViewItem.Text)
             Assert.False(f.Text.StartsWith("*"))
             f.Project.Collections(1).Songs(0).Rename("Theme")
+            Find(Of TextBox)(f, "txtAuthor").Text = "Me"
             Dim Before = IO.File.GetLastWriteTimeUtc(Path)
             Threading.Thread.Sleep(20)
             MenuClick(f, "miFileSave")                        ' saved before: no dialog
             Assert.NotEqual(Before, IO.File.GetLastWriteTimeUtc(Path))
+            Assert.Equal("Me", f.Project.Author)
             Assert.False(f.Project.IsDirty)
         Finally
             Finish(f)
@@ -213,6 +221,9 @@ Public Class ProjectJobTests
             ' The check refuses the ROM; the browse for another one is cancelled.
             Dim Seen = Answering(Sub() MenuClick(f, "miFileOpen"), FilePath(Path), "OK", Nothing, "OK")
             Assert.Equal({"Open Project", "ERROR", "Open ROM File", "ERROR"}, Seen)
+            Assert.True(f.Project Is P)
+            IO.File.WriteAllText(Path, "not a project")
+            Assert.Equal({"Open Project", "ERROR"}, Answering(Sub() MenuClick(f, "miFileOpen"), FilePath(Path), "OK"))
             Assert.True(f.Project Is P)
         Finally
             Finish(f)

@@ -98,6 +98,18 @@ Public Class StartupTests
                                  Assert.Equal("", New Config().BaseRomPath)
                                  Win.Close()
                              End Using
+                             ' A project named on the command line, on the refused ROM: the message
+                             ' File › Open gives, then the main window with no project.
+                             Dim Arg = Path.Combine(Home, Environment.GetCommandLineArgs()(1))
+                             Directory.CreateDirectory(Path.GetDirectoryName(Arg))
+                             TestProject.Build().SaveProject(Arg)
+                             Using Dialogs As New Answerer("OK", "Cancel", "OK"), Win As New frmSmme
+                                 Win.Show()
+                                 Assert.StartsWith("Orignal base ROM not found.", Dialogs.Seen.Last())
+                                 Assert.True(Win.Visible)
+                                 Assert.Null(Win.Project)
+                                 Win.Close()
+                             End Using
                          End Sub)
         Finally
             Environment.CurrentDirectory = OldDir

@@ -141,8 +141,7 @@ Namespace Forms
             ' Args(0) is the executable path, so Args(1) is the first real argument. A missing
             ' file falls back to a new project without any message.
             If Args.Length > 1 AndAlso File.Exists(Args(1)) Then
-                ' Only the dialog overload of OpenProject catches BaseRomException. From here that
-                ' exception propagates out of Load.
+                ' A refused file leaves the program at its main window with no project.
                 OpenProject(Args(1))
             Else
                 cmdNew()
@@ -292,6 +291,7 @@ Namespace Forms
 #Region "Loading/Closing/Saving"
 
         Public Function SaveProjectAs() As Boolean
+            ProjectView.BeforeUnload()
             Using sfd As New SaveFileDialog
                 sfd.Title = "Save Project As"
                 sfd.Filter = "SMME Project Files (*.SmmeProj)|*.SmmeProj|All Files (*.*)|*.*"
@@ -380,18 +380,14 @@ Namespace Forms
 
         Public Sub OpenProject()
 
-            Try
-                If Not OpenProjectSubproc() Then Exit Sub
+            If Not OpenProjectSubproc() Then Exit Sub
 
-                If Not String.IsNullOrEmpty(Project.LastNodePath) Then
-                    ProjectTreeView.SelectNodePath(Project.LastNodePath)
-                End If
-                ProjectTreeView.ExpandNodePathsFromProject()
-                HandleView()
-                RaiseEvent ProjectOpened(Me, EventArgs.Empty)
-            Catch ex As BaseRomException
-                MsgBox("Orignal base ROM not found." & vbNewLine & "Project opening canceled.", MsgBoxStyle.Critical, "ERROR")
-            End Try
+            If Not String.IsNullOrEmpty(Project.LastNodePath) Then
+                ProjectTreeView.SelectNodePath(Project.LastNodePath)
+            End If
+            ProjectTreeView.ExpandNodePathsFromProject()
+            HandleView()
+            RaiseEvent ProjectOpened(Me, EventArgs.Empty)
         End Sub
 
         Public Sub OpenProject(Path As String)
@@ -420,7 +416,16 @@ Namespace Forms
         End Function
 
         Private Function OpenProjectSubproc(Path As String) As Boolean
-            Dim prj As Project.Project = SMME.Project.Project.OpenProject(Path)
+            Dim prj As Project.Project
+            Try
+                prj = SMME.Project.Project.OpenProject(Path)
+            Catch ex As BaseRomException
+                MsgBox("Orignal base ROM not found." & vbNewLine & "Project opening canceled.", MsgBoxStyle.Critical, "ERROR")
+                Return False
+            Catch ex As InvalidDataException
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "ERROR")
+                Return False
+            End Try
             ' Nothing from Project.Project.OpenProject leaves the current project in place.
             If prj Is Nothing Then Return False
             Project = prj
@@ -1427,10 +1432,11 @@ Namespace Forms
 #Region "Data Object Event Handlers"
 
         ''' <summary>
-        ''' Tree expansion state is copied into the project just before saving, so it is stored with
-        ''' the project file.
+        ''' The project view's pending edits and the tree expansion state are copied into the project
+        ''' just before saving, so they are stored with the project file.
         ''' </summary>
         Private Sub OnProjectBeforeSave(sender As Object, e As System.EventArgs) Handles _Project.BeforeSave
+            ProjectView.BeforeUnload()
             FlushExpandedNodes()
         End Sub
 

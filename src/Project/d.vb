@@ -645,7 +645,7 @@ Namespace Project
         End Sub
 
         Public Function ValidateProjectName(ByVal Name As String) As Boolean
-            If String.IsNullOrEmpty(Name) Then
+            If String.IsNullOrEmpty(Name) OrElse Name.Contains("\") Then
                 Return False
             End If
             Return True
