@@ -168,6 +168,15 @@ Public Module Globals
 
     Private Property SavedDrawSettings As DrawSettings = Nothing
 
+    ''' <summary>
+    ''' Opens a file or address with the system's handler. Mono's shell start does not hand a
+    ''' document to the desktop's handler, so outside Windows it goes to xdg-open.
+    ''' </summary>
+    Public Function OpenWithSystem(ByVal Target As String) As Process
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return Process.Start("xdg-open", Target)
+        Return Process.Start(Target)
+    End Function
+
 #Region "Generic Framework Methods"
 
 #Region "System.Object"

@@ -47,9 +47,15 @@ Public Class ExportTests
     <Fact> Public Sub SongExportsAsSpcFile()
         Dim P = TestProject.Build(), path = TempFile(".spc")
         Try
+            ' An edited song's unchanged pattern, bound to a tree node as the tree binds it: the
+            ' export's copy gets the auto events, the open project's tree is left as it was.
+            Dim Node As New Windows.Forms.TreeNode
+            P.Collections(2).Songs(0).Sheets(0).Patterns(0).AddNote(40, 24, 12)
+            P.Collections(2).Songs(0).Sheets(0).Patterns(1).TreeViewItem = Node
             Using tv As New Controls.ctlProjectTreeView
                 tv.ExportSpcFile(P.Collections(1).Songs(1), path)
             End Using
+            Assert.Equal(Drawing.Color.Empty, Node.ForeColor)
             Dim spc = File.ReadAllBytes(path), rom = File.ReadAllBytes(TestProject.RomPath)
             Assert.Equal(&H10200, spc.Length)
             Assert.Equal("SNES-SPC700 Sound File Data v0.30", Text.Encoding.ASCII.GetString(spc, 0, 33))

@@ -160,11 +160,15 @@ Public Class PatternViewTests
             Using Answer(Of frmEventByteValue)(Sub(d)
                                                    Shown = {d.Time, d.Value}
                                                    d.Value = 100
+                                                   d.Time = 6
                                                End Sub)
                 v.EventView_ChannelVolume_OpenDialog(v.EventObjects.Single(Function(o) o.ProjectEvent Is VolEvt))
             End Using
             Assert.Equal({24, 200}, Shown)
             Assert.Equal(100, VolEvt.Param1)
+            ' Moved before the pan event: the pattern and the view keep their events in tick order.
+            Assert.Equal({0, 6, 12}, Pat.Events.Select(Function(e) e.Tick))
+            Assert.Equal({0, 6, 12}, v.EventObjects.Select(Function(o) o.Tick))
         Finally
             v.FindForm().Dispose()
         End Try

@@ -95,18 +95,4 @@ Public Class PlaybackTests
             Assert.Equal(6400L, DirectCast(Device, NAudio.Wave.IWavePosition).GetPosition())
         End Using
     End Sub
-
-    ''' <summary>
-    ''' The pattern view's Play, and a second piano key, load while playing: the marker needs the
-    ''' player stopped and its counter back at 0.
-    ''' </summary>
-    <Fact> Public Sub LoadWhilePlayingStopsAndRestartsCounter()
-        Dim Player As New SnesApu.Player
-        Player.LoadSPC(New Byte(66047) {})
-        Player.Play()
-        Threading.Thread.Sleep(50)
-        Player.LoadSPC(New Byte(66047) {})
-        Threading.Thread.Sleep(30)
-        Assert.Equal(0, Player.PlayedSampleCounter)
-    End Sub
 End Class

@@ -1,4 +1,4 @@
-' Placeholder until the real tests arrive: the synthetic ROM is built, and the check refuses it.
+' The synthetic ROM the tests run on is built at full size, and the base-ROM check refuses it.
 Public Class SmokeTest
     <Fact> Public Sub TestRomIsBuiltAndRefused()
         Dim path = IO.Path.GetTempFileName()

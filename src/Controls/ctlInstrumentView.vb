@@ -392,7 +392,14 @@ Public Class ctlInstrumentView
         If Me.Instrument.SoundFile Is Nothing Then Return
 
         Me._SoundPlayer = SMME.Globals.SoundPlayer
-        Dim bytSpcBytes As Byte() = Me.Instrument.ExportSpcData(NoteValue, Volume)
+        Dim bytSpcBytes As Byte()
+        ' A failed export (e.g. a sample too long) shows its message and plays nothing.
+        Try
+            bytSpcBytes = Me.Instrument.ExportSpcData(NoteValue, Volume)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Error Exporting SPC")
+            Return
+        End Try
         SMME.Globals.SoundPlayer.LoadSPC(bytSpcBytes)
         SMME.Globals.SoundPlayer.Play()
     End Sub

@@ -63,6 +63,8 @@ Namespace Controls
             If EventByteValueForm.ShowDialog = DialogResult.OK Then
                 EvtObj.Tick = EventByteValueForm.Time
                 EvtObj.Param1 = EventByteValueForm.Value
+                ProjectPattern.SortItems()
+                SortItems()
                 ProjectPattern.RaiseContentChanged()
                 InvalidateEventView()
             End If
@@ -498,6 +500,8 @@ Namespace Controls
             If EventByteValueForm.ShowDialog = DialogResult.OK Then
                 EvtObj.Tick = EventByteValueForm.Time
                 EvtObj.Param1 = EventByteValueForm.Value
+                ProjectPattern.SortItems()
+                SortItems()
                 ProjectPattern.RaiseContentChanged()
                 InvalidateEventView()
             End If
@@ -611,11 +615,6 @@ Namespace Controls
 #End Region
 
 #Region "Event View - Instruments"
-
-        ''' <summary>
-        ''' Each instrument row is 20px. Event rectangles sit 4px below the row top and are 16px
-        ''' tall.
-        ''' </summary>
 
         ''' <summary>
         ''' Shared by every instance of the control. Built on first read: bottom-aligned, single

@@ -9,10 +9,6 @@ Namespace Controls
 
 #Region "Constants"
 
-        ''' <summary>
-        ''' Row pitch for the legacy lane labels and the instrument box height used in UiLength.
-        ''' </summary>
-
 #End Region
 
 #Region "Properties"

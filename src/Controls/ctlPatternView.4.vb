@@ -444,6 +444,8 @@ Namespace Controls
             If PanForm.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 EvtObj.Tick = PanForm.Time
                 EvtObj.Param1 = PanForm.RawValue
+                Me.ProjectPattern.SortItems()
+                Me.SortItems()
                 Me.ProjectPattern.RaiseContentChanged()
                 Me.InvalidateEventView()
             End If

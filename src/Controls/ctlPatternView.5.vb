@@ -295,6 +295,8 @@ Namespace Controls
             If EventByteValueForm.ShowDialog = Windows.Forms.DialogResult.OK Then
                 EvtObj.Tick = EventByteValueForm.Time
                 EvtObj.Param1 = EventByteValueForm.Value
+                ProjectPattern.SortItems()
+                SortItems()
                 ProjectPattern.RaiseContentChanged()
                 InvalidateEventView()
             End If
@@ -807,6 +809,8 @@ Namespace Controls
             If EventByteValueForm.ShowDialog = Windows.Forms.DialogResult.OK Then
                 EvtObj.Tick = EventByteValueForm.Time
                 EvtObj.Param1 = EventByteValueForm.Value
+                ProjectPattern.SortItems()
+                SortItems()
                 ProjectPattern.RaiseContentChanged()
                 InvalidateEventView()
             End If

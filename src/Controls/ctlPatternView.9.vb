@@ -12,10 +12,6 @@ Namespace Controls
         ''' The default note range shown is 0 up to this value. CheckNoteRange only ever widens it.
         ''' </summary>
         Public Const DefaultNumNotesOnRoll As Integer = 84
-        ''' <summary>
-        ''' This is the height in pixels of one event lane. Lane n starts n times this value below
-        ''' the top of the event view.
-        ''' </summary>
 
 #End Region
 

@@ -74,11 +74,11 @@ Namespace Formats
                 Return Samples16bit
             End If
             ' Drops the low bits so that only the top 16 remain. For example, a 32-bit 0x7FFF0000
-            ' shifted by 16 gives 0x7FFF (32767).
+            ' shifted by 16 gives 0x7FFF (32767). 8-bit samples move up instead: -128 gives -32768.
             Dim Shift As Integer = BitDepth - 16
             Dim Res(Samples.Length - 1) As Short
             For I As Integer = 0 To Samples.Length - 1
-                Res(I) = Samples(I) >> Shift
+                Res(I) = If(Shift < 0, CShort(Samples(I)) << -Shift, Samples(I) >> Shift)
             Next
             Return Res
         End Function
@@ -145,7 +145,8 @@ Namespace Formats
                     For I As Integer = 0 To NumSamples - 1
                         Total = 0
                         For J As Integer = 0 To Channels - 1
-                            Total += Reader.ReadSByte
+                            ' 8-bit WAV samples are unsigned, with 128 as silence.
+                            Total += Reader.ReadByte - 128
                         Next
                         ' Channels are averaged into one value, rounded, and clamped to the target
                         ' range. For example, stereo values 100 and 301 give 401 / 2 = 200.5, and
@@ -271,7 +272,7 @@ Namespace Formats
             Dim Parts As UInteger
             Parts = SampleRate
             Writer.Write(Parts) 'Sample rate
-            Parts = SampleRate * 16 'Bits per second
+            Parts = SampleRate * 2 'Bytes per second
             Writer.Write(Parts)
             ' This is the block align: 1 channel times 2 bytes.
             Words = 2 'Bytes per full sample

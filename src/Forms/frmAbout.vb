@@ -12,14 +12,14 @@ Public Class frmAbout
     End Sub
 
     ''' <summary>
-    ''' The address is passed to the shell, which opens it in the default browser.
+    ''' The address goes to OpenWithSystem, which opens it in the default browser.
     ''' </summary>
     Private Sub llGitPage_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles llGitPage.LinkClicked
-        Process.Start("https://git.example/smme-binaries/")
+        OpenWithSystem("https://git.example/smme-binaries/")
     End Sub
 
     Private Sub llDiscord_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles llDiscord.LinkClicked
-        Process.Start("https://chat.example/smme-community")
+        OpenWithSystem("https://chat.example/smme-community")
     End Sub
 
 End Class

@@ -781,9 +781,9 @@ Namespace Forms
                 DownloadUrl = VersionLines(1)
                 If IsNewerVersion(VersionStr) Then
                     If MsgBox("There is a new version of SMME available." & vbCrLf & "Version: " & VersionStr & vbCrLf & "Open the download page?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                        ' The second line is handed to the shell as is and opens with its default
+                        ' The second line is handed to the system as is and opens with its default
                         ' handler.
-                        Process.Start(DownloadUrl)
+                        OpenWithSystem(DownloadUrl)
                     End If
                 Else
                     If Not Silent Then
@@ -1681,10 +1681,9 @@ Namespace Forms
         Public Sub cmdHelpContents()
             ' A running help viewer is brought to the front instead of being started again. A
             ' relative file name is resolved against the current working directory.
-            ' Mono's shell start does not hand a document to the desktop's handler, so outside
-            ' Windows the file goes to xdg-open, the system's handler; that viewer is not tracked.
+            ' Outside Windows the file goes to xdg-open (OpenWithSystem); that viewer is not tracked.
             If Environment.OSVersion.Platform <> PlatformID.Win32NT Then
-                Process.Start("xdg-open", "SMME.chm")
+                OpenWithSystem("SMME.chm")
             ElseIf HelpProcess Is Nothing OrElse HelpProcess.HasExited Then
                 HelpProcess = Process.Start("SMME.chm")
             Else

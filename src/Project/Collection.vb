@@ -422,13 +422,14 @@ Public Class Collection
             For i As Integer = 0 To ((16 - ((SoundTabl.MapEntry.SpcAddress + m.Position) Mod 16)) Mod 16) - 1
                 bw.Write(CType(&HFF, Byte))
             Next
+            ' Checked before PayloadLength (a UInt16) takes the length.
+            If Not SkipSizeChecks Then
+                AssertFit("Sample Data", m.Length, 19178)
+            End If
             SoundTabl.Data = m.ToArray
             SoundTabl.MapEntry.PayloadLength = m.Length
             bw.Close()
         End Using
-        If Not SkipSizeChecks Then
-            AssertFit("Sample Data", SoundTabl.MapEntry.PayloadLength, 19178)
-        End If
 #End Region
 #Region "Write SampTabl"
         If Not (Status Is Nothing) Then
@@ -950,7 +951,7 @@ Public Class Collection
         End If
 
         Dim sf As SoundFile = Nothing
-        sf = SoundFile.ImportFromFile(FilePath)
+        sf = SoundFile.ImportFromFile(dest)
         If sf Is Nothing Then
             Exit Sub
         End If

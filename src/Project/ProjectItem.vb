@@ -823,8 +823,9 @@ Public MustInherit Class ProjectItem
     End Sub
 
     Public Sub DeepCopyBasePropsTo2(ByRef obj As ProjectItem)
-        ' Copies raw fields, including the file indices and IsReadOnly, and shares the
-        ' TreeViewItem. UniqueId, ChildFileIndices, parent, project and children are not copied.
+        ' Copies raw fields, including the file indices and IsReadOnly. TreeViewItem, UniqueId,
+        ' ChildFileIndices, parent, project and children are not copied, so the copy is not bound
+        ' to this item's tree node.
         obj._Creation = _Creation
         obj._FileIndex = _FileIndex
         obj._IsReadOnly = _IsReadOnly
@@ -835,14 +836,12 @@ Public MustInherit Class ProjectItem
         obj._OriginalSpcAddress = _OriginalSpcAddress
         obj._OriginalSpcLength = _OriginalSpcLength
         obj._ParentFileIndex = _ParentFileIndex
-        obj._TreeViewItem = _TreeViewItem
         obj._ShouldPreserve = _ShouldPreserve
         obj._ItemNotes = _ItemNotes
     End Sub
 
     Public Sub CopyForOtherCollectionTo(ByRef obj As ProjectItem)
-        ' Same fields as DeepCopyBasePropsTo2 except TreeViewItem, so the copy is not bound to
-        ' this item's tree node.
+        ' Same fields as DeepCopyBasePropsTo2.
         obj._Creation = _Creation
         obj._FileIndex = _FileIndex
         obj._IsReadOnly = _IsReadOnly
