@@ -364,6 +364,26 @@ Public Class ProjectJobTests
         End Try
     End Sub
 
+    ''' <summary>While a node's label is edited, the keys are the editor's: the open pattern view
+    ''' gets none of them (the form previews every key).</summary>
+    <Fact> Public Sub LabelEditingKeepsKeysFromTheOpenView()
+        Dim f = Start()
+        Try
+            Dim Pat = f.Project.Collections(1).Songs(0).Sheets(0).Patterns(0)
+            Tree(f).SelectedNode = Pat.TreeViewItem
+            SendKeysTo(Tree(f), Keys.F2)
+            SendKeysTo(f, Keys.Control Or Keys.A)
+            SendKeysTo(f, Keys.Delete)
+            Assert.Single(Pat.Notes)
+            Pat.TreeViewItem.EndEdit(True)
+            SendKeysTo(f, Keys.Control Or Keys.A)
+            SendKeysTo(f, Keys.Delete)
+            Assert.Empty(Pat.Notes)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
     <Fact> Public Sub DeleteThenRevertBringsTheItemsBack()
         Dim f = Start()
         Try
@@ -381,6 +401,15 @@ Public Class ProjectJobTests
             Assert.True(Song.Sequence.All(Function(s) s.Sheet Is Song.Sheets(0)))
             Assert.True(Song.TreeViewItem.Nodes(0).Tag Is Song.Sheets(0))
             Assert.False(Song.TreeViewItem.NodeFont.Strikeout)
+            ' Once saved (a save pins each item's original name), a collection revert reverts
+            ' each changed song, "Song 10" after "Song 1" too.
+            Dim Path = IO.Path.GetTempFileName()
+            f.SaveProject(Path)
+            IO.File.Delete(Path)
+            Song.Creation = ProjectItemCreationTypes.Modified
+            c1.Songs(1).Rename("Song 10", True)
+            Answering(Sub() Context(f, c1.TreeViewItem, "miCollectionRevertToBaseROM"), "Yes")
+            Assert.Equal("Song 2", c1.Songs(1).Name)
             ' A renamed collection reverts with all it holds.
             c1.Rename("Mine", True)
             Answering(Sub() Context(f, c1.TreeViewItem, "miCollectionRevertToBaseROM"), "Yes")
@@ -481,6 +510,33 @@ Public Class ProjectJobTests
         End Try
     End Sub
 
+    ''' <summary>Shift held, a drop on another collection moves the item: its old node goes. A name
+    ''' taken there refuses the move, and the source stays.</summary>
+    <Fact> Public Sub ShiftDroppingMovesAnItemUnlessItsNameIsTaken()
+        Dim f = Start()
+        Try
+            Dim c1 = f.Project.Collections(1), c2 = f.Project.Collections(2), c3 = f.Project.Collections(3)
+            c2.SoundFiles(0).Rename("Snare")
+            c1.AddSoundFileFromSoundFile(c2.SoundFiles(0))
+            c1.AddNewInstrument("Bass")
+            Dim Snare = c1.SoundFiles.Last(), Bass = c1.Instruments.Last()
+            Shifted(Sub()
+                        TreeView(f).DoItemDrop(New DataObject(Snare), c3.TreeViewItem)
+                        TreeView(f).DoItemDrop(New DataObject(Bass), c2.TreeViewItem)
+                        Answering(Sub() TreeView(f).DoItemDrop(New DataObject(c1.SoundFiles(0)), c3.TreeViewItem), "OK")
+                        Answering(Sub() TreeView(f).DoItemDrop(New DataObject(c1.Instruments(0)), c2.TreeViewItem), "OK")
+                    End Sub)
+            Assert.Equal({"Sample 1"}, c1.TreeViewItem.Nodes("Sound Files").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal({"Instrument 1"}, c1.TreeViewItem.Nodes("Instruments").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal("Snare", c3.SoundFiles.Last().Name)
+            Assert.Equal("Bass", c2.Instruments.Last().Name)
+            Assert.Equal(ProjectItemCreationTypes.Unmodified, c1.SoundFiles(0).Creation)
+            Assert.Equal(ProjectItemCreationTypes.Unmodified, c1.Instruments(0).Creation)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
     <Fact> Public Sub ThePlaylistAddsSheetsSetsTheLoopAndMovesRemovesAndClearsItems()
         Dim f = Start()
         Try
@@ -513,6 +569,45 @@ Public Class ProjectJobTests
             Assert.Empty(Song.Sequence)
             Assert.Equal(0, List.Items.Count)
             Assert.True(Song.Creation = ProjectItemCreationTypes.Modified)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
+    ''' <summary>A sheet dropped above the loop row leaves the loop on its sheet; a double-click on a
+    ''' row selects its sheet's node, also after an ancestor's rename.</summary>
+    <Fact> Public Sub DroppingASheetKeepsTheLoopAndDoubleClickSelectsTheSheet()
+        Dim f = Start()
+        Try
+            Dim Song = f.Project.Collections(1).Songs(0), Sheet = Song.Sheets(0)
+            For i = 1 To 3 : Song.AddSequenceItem(New SequenceItem(Sheet, i + 1)) : Next
+            Song.SetSequenceLoopIndex(1)
+            Tree(f).SelectedNode = Song.TreeViewItem
+            Dim List = Find(Of ListView)(f.ActiveView, "lvPlaylist")
+            Dim At = List.PointToScreen(List.GetItemRect(1).Location + New Drawing.Size(2, 2))
+            Raise(List, "OnDragDrop", New DragEventArgs(New DataObject(Sheet), 0, At.X, At.Y, DragDropEffects.Link, DragDropEffects.Link))
+            Assert.Equal(5, Song.Sequence.Count)
+            Assert.Equal(2, Song.SequenceLoopIndex)
+            Assert.EndsWith("2 times (loop)", List.Items(2).Text)
+            Song.Rename("Theme", True)
+            List.Items(1).Selected = True
+            Raise(List, "OnDoubleClick", EventArgs.Empty)
+            Assert.True(Tree(f).SelectedNode Is Sheet.TreeViewItem)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
+    ''' <summary>Collection › Disassembly writes the dump of a song that doesn't loop; handing it to
+    ''' the editor named in the code then fails with that handler's message.</summary>
+    <Fact> Public Sub TheCollectionDisassemblyWritesItsDump()
+        Dim f = Start()
+        Try
+            Dim Count = Globals.TempFileList.Count
+            Answering(Sub() Context(f, f.Project.Collections(1).TreeViewItem, "miCollectionDisassembly"), "OK")
+            Assert.Equal(Count + 1, Globals.TempFileList.Count)
+            Assert.Contains("; Song 1 sheets", IO.File.ReadAllText(Globals.TempFileList.Last()))
+            IO.File.Delete(Globals.TempFileList.Last())
         Finally
             Finish(f)
         End Try
@@ -600,6 +695,17 @@ Public Class ProjectJobTests
     ''' <summary>Raises a control's input event (a key press, a click) as its own input does.</summary>
     Private Shared Sub Raise(c As Control, Method As String, e As EventArgs)
         c.GetType().GetMethod(Method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+    ''' <summary>Runs Act with Shift held, as the X11 driver's key state records it.</summary>
+    Private Shared Sub Shifted(Act As System.Action)
+        Dim Kb = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim State = DirectCast(Kb.GetType().GetField("key_state_table", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Kb), Byte())
+        State(Keys.ShiftKey) = &H80
+        Try
+            Act()
+        Finally
+            State(Keys.ShiftKey) = 0
+        End Try
     End Sub
     Private Shared Sub SendKeysTo(c As Control, k As Keys)
         Raise(c, "OnKeyDown", New KeyEventArgs(k))

@@ -189,7 +189,7 @@ Partial Public Class ctlProjectTreeView
         For Each Item As ProjectItem In Items
             ' Reverting an item rebuilds all of its descendants from the base ROM, so a descendant
             ' listed after it (its old object, no longer in the tree) is not reverted again.
-            If Reverted.Any(Function(r) Item.FullItemPath.StartsWith(r.FullItemPath & "")) Then Continue For
+            If Reverted.Any(Function(r) Item.FullItemPath.StartsWith(r.FullItemPath & "\")) Then Continue For
             RevertItem(Item)
             Reverted.Add(Item)
         Next
@@ -451,8 +451,9 @@ Partial Public Class ctlProjectTreeView
         Try
             ' The source is deleted only after the add succeeds. A full target collection
             ' therefore leaves the sound file where it was.
+            Dim Count As Integer = TargetCollection.SoundFiles.Length
             TargetCollection.AddSoundFileFromSoundFile(SourceSoundFile)
-            SourceSoundFile.Collection.DeleteSoundFile(SourceSoundFile)
+            If TargetCollection.SoundFiles.Length > Count Then DeleteSoundFile(SourceSoundFile)
         Catch ex As Exceptions.TooManySoundFilesException
             MsgBox("Cannot move sound file. There are too many sound files in the collection.", MsgBoxStyle.Critical, "Error Adding Sound File")
         End Try
@@ -470,8 +471,9 @@ Partial Public Class ctlProjectTreeView
         Try
             ' As with sound files, the source instrument is removed only after the target accepts
             ' the copy.
+            Dim Count As Integer = TargetCollection.Instruments.Length
             TargetCollection.AddInstrumentFromInstrument(SourceInstrument)
-            SourceInstrument.Collection.DeleteInstrument(SourceInstrument)
+            If TargetCollection.Instruments.Length > Count Then DeleteInstrument(SourceInstrument)
         Catch ex As Exceptions.TooManyInstrumentsException
             MsgBox("Cannot move instrument. There are too many instruments in the collection.", MsgBoxStyle.Critical, "Error Adding Instrument")
         End Try

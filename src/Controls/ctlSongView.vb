@@ -420,7 +420,7 @@ Public Class ctlSongView
             ' used.
             If seqi.Type = SequenceItem.SequenceItemTypes.PlaySheet Then
                 Dim sht As Sheet = seqi.Sheet
-                SelectNodePath(SMME.Forms.frmSmme.MainForm.ProjectTreeView.tvProjectTree, sht.FullTreePath)
+                SMME.Forms.frmSmme.MainForm.ProjectTreeView.tvProjectTree.SelectedNode = sht.TreeViewItem
             End If
         End If
     End Sub
@@ -462,16 +462,6 @@ Public Class ctlSongView
                     Else
                         ' target item is not an item - insert at end
                         _insert_index = lvPlaylist.Items.Count
-                    End If
-
-                    ' An insert at or above the loop item pushes that item down one place, so the
-                    ' loop index follows it.
-                    If IsSongPresent AndAlso _
-                        ProjectSong.SequenceLoopIndex <> -1 AndAlso _
-                        _insert_index <= ProjectSong.SequenceLoopIndex Then
-                        ' the new item is inserted at or above the loop index
-                        ' move the loop marker by 1
-                        ProjectSong.SetSequenceLoopIndex(ProjectSong.SequenceLoopIndex + 1)
                     End If
 
                     ' List view and sequence are inserted at the same index to keep them in step.

@@ -1085,6 +1085,8 @@ Namespace Forms
             ' The view gets only the key code, because KeyValue carries no modifier flags.
             ' ProcessKeys below gets the full KeyData, modifiers included. KeyPreview is on, so
             ' the form sees keys before the focused child control does.
+            ' While the tree's label editor (a TextBox child of the tree under Mono) shows, keys are its own.
+            If ProjectTreeView.tvProjectTree.Controls.OfType(Of TextBox)().Any(Function(t) t.Visible) Then Return
             If ActiveView IsNot Nothing Then CType(ActiveView, IProjectItemView).NotifyKeyDown(sender, New KeyEventArgs(CType(e.KeyValue, Keys)))
             If ProcessKeys(e.KeyData) Then
                 ' SuppressKeyPress also stops the KeyPress event, so a key a view has consumed

@@ -618,8 +618,7 @@ Namespace NSPC
                         Dim SheetStarts2N As New List(Of UInt16)
                         Dim SeqLUT As New Dictionary(Of UInt16, UInt16())
                         ' A sequence is printed word by word until a 00FF word, which is followed
-                        ' by a loop-target word and one closing word. No other value, including 0,
-                        ' stops this loop.
+                        ' by a loop-target word and one closing word, or until a 0000 word (no loop).
                         While (True)
                             Dim tpcv As UInt16 = SMME.Globals.MakeWord(Me.Data(i), Me.Data(i + 1))
                             i += 2
@@ -631,6 +630,9 @@ Namespace NSPC
                                 tpcv = SMME.Globals.MakeWord(Me.Data(i), Me.Data(i + 1))
                                 i += 2
                                 sb.Append(String.Format("                     {0}", tpcv.ToString("X4")))
+                                Exit While
+                            ElseIf tpcv = 0 Then
+                                sb.Append(tpcv.ToString("X4"))
                                 Exit While
                             Else
                                 sb.AppendLine(String.Format("{0}", tpcv.ToString("X4")))
