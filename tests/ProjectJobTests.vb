@@ -412,11 +412,7 @@ Public Class ProjectJobTests
             Assert.True(Song.Sequence.All(Function(s) s.Sheet Is Song.Sheets(0)))
             Assert.True(Song.TreeViewItem.Nodes(0).Tag Is Song.Sheets(0))
             Assert.False(Song.TreeViewItem.NodeFont.Strikeout)
-            ' Once saved (a save pins each item's original name), a collection revert reverts
-            ' each changed song, "Song 10" after "Song 1" too.
-            Dim Path = IO.Path.GetTempFileName()
-            f.SaveProject(Path)
-            IO.File.Delete(Path)
+            ' A collection revert reverts each changed song, "Song 10" after "Song 1" too.
             Song.Creation = ProjectItemCreationTypes.Modified
             c1.Songs(1).Rename("Song 10", True)
             Answering(Sub() Context(f, c1.TreeViewItem, "miCollectionRevertToBaseROM"), "Yes")

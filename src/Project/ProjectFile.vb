@@ -43,9 +43,6 @@ Partial Public Class Project
 			Dim nspcCollection = Formats.Converter.ToNspcCollectionByIndex(rom, collectionCounter, True, True)
 			Dim newCollection As New Collection
 			newCollection.IsReadOnly = makeReadOnly
-			' This copies the default name before the known name is assigned below, so
-			' OriginalName keeps the default.
-			newCollection.OriginalName = newCollection.Name
 			newCollection.Project = Me
 			newCollection.ParentItem = Me
 			newCollection.Creation = ProjectItemCreationTypes.Unmodified
@@ -66,6 +63,7 @@ Partial Public Class Project
 
 			'name
 			newCollection.Name = SM.Names.Names.GetKnownCollectionName(nspcCollection.RomAddress, collectionCounter + 1, False)
+			newCollection.OriginalName = newCollection.Name
 			newCollection.CollectionIndex = CShort(collectionCounter)
 
 			'SOUND FILES
@@ -124,7 +122,6 @@ Partial Public Class Project
 				Dim newSoundFile As New SoundFile
 				newSoundFile.IsReadOnly = makeReadOnly
 				newSoundFile.NspcIndex = nspcSample.Index
-				newSoundFile.OriginalName = newSoundFile.Name
 				newSoundFile.Project = Me
 				newSoundFile.ParentItem = newCollection
 				newSoundFile.Creation = ProjectItemCreationTypes.Unmodified
@@ -144,6 +141,7 @@ Partial Public Class Project
 
 				'name
 				newSoundFile.Name = SM.Names.Names.GetKnownSampleName(nspcSample.RomAddress, sampleCounter, True)
+				newSoundFile.OriginalName = newSoundFile.Name
 
 				'loop
 				If nspcSampleData.IsLooped Then newSoundFile.LoopPoint(False) = nspcSample.LoopSample Else newSoundFile.LoopPoint(False) = -1
@@ -194,7 +192,6 @@ Partial Public Class Project
 				Dim newInstrument As New Instrument
 				newInstrument.IsReadOnly = makeReadOnly
 				newInstrument.NspcIndex = nspcInstrument.Index
-				newInstrument.OriginalName = newInstrument.Name
 				' Preservation is looked up by collection index and the instrument's original
 				' index.
 				newInstrument.ShouldPreserve = NSPC.Music.Preservations.IsInstrumentPreserved(collectionCounter, newInstrument.NspcIndex)
@@ -210,6 +207,7 @@ Partial Public Class Project
 
 				'name
 				newInstrument.Name = SM.Names.Names.GetKnownInstrumentName(nspcInstrument.RomAddress, instrumentCounter, True)
+				newInstrument.OriginalName = newInstrument.Name
 
 				'instr id
 				AssignIdToInstrument(newInstrument)
@@ -287,7 +285,6 @@ Partial Public Class Project
 				'new
 				Dim newSong As New Song
 				newSong.IsReadOnly = makeReadOnly
-				newSong.OriginalName = newSong.Name
 				newSong.Project = Me
 				newSong.ParentItem = newCollection
 				newSong.Creation = ProjectItemCreationTypes.Unmodified
@@ -300,6 +297,7 @@ Partial Public Class Project
 
 				'name
 				newSong.Name = SM.Names.Names.GetKnownSongName(nspcSong.RomAddress, t2 + 1, False)
+				newSong.OriginalName = newSong.Name
 
 				'sequence
 				newSong.SequenceOriginalRomAddress = nspcSong.SequenceRomAddress
@@ -320,7 +318,6 @@ Partial Public Class Project
 
 					Dim newSheet As New Sheet
 					newSheet.IsReadOnly = makeReadOnly
-					newSheet.OriginalName = newSheet.Name
 					newSheet.Project = Me
 					newSheet.ParentItem = newSong
 					newSheet.Creation = ProjectItemCreationTypes.Unmodified
@@ -332,6 +329,7 @@ Partial Public Class Project
 					newSheet.OriginalSpcLength = nspcSheet.SpcLength
 
 					newSheet.Name = SM.Names.Names.GetKnownSheetName(nspcSheet.RomAddress, sheetCounter, True)
+					newSheet.OriginalName = newSheet.Name
 					' Sets the sheet's length to the total tick length of the source sheet.
 					newSheet.Length(False) = CUInt(nspcSheet.TotalLength)
 
