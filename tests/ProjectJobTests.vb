@@ -10,20 +10,23 @@ Imports SMME.Project
 Public Class ProjectJobTests
 
     ''' <summary>Runs Act while answering, in order, the modal dialogs it shows: a button's text is
-    ''' pressed, an Action fills the dialog first, Nothing just closes it. Returns their titles.</summary>
-    Private Shared Function Answering(Act As System.Action, ParamArray Items As Object()) As List(Of String)
+    ''' pressed, an Action fills the dialog first, Nothing just closes it; one more fails the test.
+    ''' Returns their titles.</summary>
+    Friend Shared Function Answering(Act As System.Action, ParamArray Items As Object()) As List(Of String)
         Dim Todo As New Queue(Of Object)(Items), Seen As New List(Of String)
         Dim Done As New HashSet(Of Form), Failed As Exception = Nothing, Since As New Dictionary(Of Form, Date)
         Using Tim As New Timer With {.Interval = 30}
             AddHandler Tim.Tick, Sub()
                                      Dim d = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso Not Done.Contains(x))
-                                     If d Is Nothing OrElse Todo.Count = 0 Then Return
+                                     If d Is Nothing Then Return
                                      ' A file dialog lists its folder on a thread of its own: let it finish first.
                                      If Not Since.ContainsKey(d) Then Since(d) = Now
                                      If d.GetType().Name = "DialogForm" AndAlso Now - Since(d) < TimeSpan.FromMilliseconds(600) Then Return
                                      Done.Add(d)
                                      Seen.Add(d.Text)
                                      Try
+                                         ' A dialog not foreseen is closed, so the test fails instead of waiting for a person.
+                                         If Todo.Count = 0 Then Throw New InvalidOperationException("a dialog not foreseen")
                                          Dim a = Todo.Dequeue()
                                          If TypeOf a Is String Then
                                              Press(d, CStr(a))
@@ -47,14 +50,14 @@ Public Class ProjectJobTests
     Private Shared Function All(Of T As Control)(c As Control) As IEnumerable(Of T)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) If(TypeOf x Is T, {DirectCast(x, T)}, {}).Concat(All(Of T)(x)))
     End Function
-    Private Shared Sub Press(c As Control, Text As String)
+    Friend Shared Sub Press(c As Control, Text As String)
         All(Of Button)(c).First(Function(b) b.Text.Replace("&", "") = Text).PerformClick()
     End Sub
     Private Shared Function Find(Of T As Control)(Root As Control, Name As String) As T
         Return DirectCast(Root.Controls.Find(Name, True).Single(), T)
     End Function
     ''' <summary>Types a path into a file dialog and presses its Save or Open button.</summary>
-    Private Shared Function FilePath(Path As String) As System.Action(Of Form)
+    Friend Shared Function FilePath(Path As String) As System.Action(Of Form)
         Return Sub(d)
                    All(Of ComboBox)(d).Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Path
                    Press(d, If(All(Of Button)(d).Any(Function(b) b.Text = "Save"), "Save", "Open"))
@@ -127,7 +130,7 @@ Public Class ProjectJobTests
     Private Shared Sub MenuClick(f As frmSmme, Entry As String)
         Item(Find(Of MenuStrip)(f, "msMainMenu").Items, Entry).PerformClick()
     End Sub
-    Private Shared Function TempDir() As String
+    Friend Shared Function TempDir() As String
         Dim d = IO.Path.Combine(IO.Path.GetTempPath(), "smme-jobs-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(d)
         Return d

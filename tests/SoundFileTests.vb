@@ -5,12 +5,6 @@ Imports SMME.Controls
 ' Sound files as the project tree's menu handlers import and save them once their file dialogs
 ' have a path, and as the instrument view plays them from its piano.
 Public Class SoundFileTests
-    Private Shared Function TempDir() As String
-        Dim d = Path.Combine(Path.GetTempPath(), "smme-sound-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(d)
-        Return d
-    End Function
-
     ''' <summary>An 8-bit mono 32000 Hz wave: unsigned samples, 128 is silence.</summary>
     Private Shared Sub WriteWave(FilePath As String, Data As Byte())
         Using bw As New BinaryWriter(File.Create(FilePath))
@@ -20,45 +14,16 @@ Public Class SoundFileTests
         End Using
     End Sub
 
-    Private Shared Function All(Of T As Control)(c As Control) As IEnumerable(Of T)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) If(TypeOf x Is T, {DirectCast(x, T)}, {}).Concat(All(Of T)(x)))
-    End Function
-
-    ''' <summary>Runs Act, answering its modal dialogs in turn: a message box by the button named,
-    ''' a file dialog by typing the path and pressing Save; one past the answers is closed.
-    ''' Returns the message boxes' texts.</summary>
-    Private Shared Function Answering(Act As System.Action, ParamArray Answers As String()) As List(Of String)
-        Dim Todo As New Queue(Of String)(Answers), Texts As New List(Of String)
-        Dim Since As New Dictionary(Of Form, Date), Done As New HashSet(Of Form)
-        Using Tim As New Timer With {.Interval = 30}
-            AddHandler Tim.Tick, Sub()
-                                     Dim d = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso Not Done.Contains(x))
-                                     If d Is Nothing Then Return
-                                     ' A file dialog lists its folder on a thread of its own: let it finish first.
-                                     If Not Since.ContainsKey(d) Then Since(d) = Now
-                                     If Now - Since(d) < TimeSpan.FromMilliseconds(600) Then Return
-                                     Done.Add(d)
-                                     Dim Text = d.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                     If Text IsNot Nothing Then Texts.Add(Text.GetValue(d))
-                                     If Todo.Count = 0 Then
-                                         d.Close()
-                                     ElseIf Text Is Nothing Then
-                                         All(Of ComboBox)(d).Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Todo.Dequeue()
-                                         All(Of Button)(d).First(Function(b) b.Text = "Save").PerformClick()
-                                     Else
-                                         All(Of Button)(d).First(Function(b) b.Text.Replace("&", "") = Todo.Peek()).PerformClick()
-                                         Todo.Dequeue()
-                                     End If
-                                 End Sub
-            Tim.Start()
-            Act()
-        End Using
-        Assert.Empty(Todo)
-        Return Texts
+    ''' <summary>Answers a message box by the button named, noting its text in Texts.</summary>
+    Private Shared Function Reply(Texts As List(Of String), Button As String) As Action(Of Form)
+        Return Sub(d)
+                   Texts.Add(CStr(d.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d)))
+                   ProjectJobTests.Press(d, Button)
+               End Sub
     End Function
 
     <Fact> Public Sub EightBitWaveImportsSavesBackAndATakenNameImportsTheRenamedCopy()
-        Dim P = TestProject.Build(), d = TempDir(), src = TempDir()
+        Dim P = TestProject.Build(), d = ProjectJobTests.TempDir(), src = ProjectJobTests.TempDir()
         Try
             P.ProjectFolder = d
             Dim c1 = P.Collections(1), Wav = Path.Combine(src, "tone.wav")
@@ -72,7 +37,8 @@ Public Class SoundFileTests
                 Assert.Equal(64000, BitConverter.ToInt32(File.ReadAllBytes(Path.Combine(src, "out.wav")), 28))
                 ' Another tone.wav: its name is taken in the project folder; renamed, it comes in as tone2.
                 WriteWave(Wav, {128, 160, 96})
-                Dim Texts = Answering(Sub() tv.ImportSoundFileToCollection(c1, Wav), "Yes", Path.Combine(d, "tone2.wav"))
+                Dim Texts As New List(Of String)
+                ProjectJobTests.Answering(Sub() tv.ImportSoundFileToCollection(c1, Wav), Reply(Texts, "Yes"), ProjectJobTests.FilePath(Path.Combine(d, "tone2.wav")))
                 Assert.Equal({"File with same name exists in the project folder. Rename?"}, Texts)
                 Dim Tone2 = c1.SoundFiles.Last()
                 Assert.Equal(("tone2", "tone2.wav"), (Tone2.Name, Tone2.Filename))
@@ -84,7 +50,7 @@ Public Class SoundFileTests
     End Sub
 
     <Fact> Public Sub PianoOnATooLongSampleShowsTheExportsMessage()
-        Dim P = TestProject.Build(), d = TempDir()
+        Dim P = TestProject.Build(), d = ProjectJobTests.TempDir()
         Try
             P.ProjectFolder = d
             Dim c1 = P.Collections(1), Wav = Path.Combine(d, "long.wav")
@@ -102,7 +68,8 @@ Public Class SoundFileTests
                 GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {Drop})
                 Dim Piano = v.Controls.Find("Piano", True).Single()
                 Dim Press = GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance)
-                Dim Texts = Answering(Sub() Press.Invoke(Piano, {New MouseEventArgs(MouseButtons.Left, 1, Piano.Width \ 2, Piano.Height - 2, 0)}), "OK")
+                Dim Texts As New List(Of String)
+                ProjectJobTests.Answering(Sub() Press.Invoke(Piano, {New MouseEventArgs(MouseButtons.Left, 1, Piano.Width \ 2, Piano.Height - 2, 0)}), Reply(Texts, "OK"))
                 Assert.Matches("^Sample Data is too long \(\d+ bytes\)\. It should be no more than 19178 bytes\.$", Texts.Single())
             End Using
         Finally
