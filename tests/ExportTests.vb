@@ -115,7 +115,9 @@ Public Class ExportTests
 
     <Fact> Public Sub ExportOfTooLongSampleRefusesWithItsMessage()
         Dim P = TestProject.Build(), path = TempFile(".smc")
-        Dim sf = P.Collections(1).SoundFiles.Last
+        Dim sf = P.Collections(1).SoundFiles(0)
+        sf.Rename("Long")
+        P.Collections(1).AddSoundFileFromSoundFile(P.Collections(2).SoundFiles(0))     ' one follows it
         sf.BrrData = New Byte(2200 * 9 - 1) {}
         sf.RaiseContentChanged()
         Dim Options = Project.Project.ExportOptions.FromConfig

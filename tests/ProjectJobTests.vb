@@ -318,8 +318,8 @@ Public Class ProjectJobTests
     <Fact> Public Sub CloseAsksAboutUnsavedChangesThenSwitchesTheViewsOff()
         Dim f = Start()
         Try
-            Tree(f).SelectedNode = f.Project.Collections(1).Songs(0).TreeViewItem
-            f.Project.Collections(1).Songs(0).Rename("Theme")
+            Tree(f).SelectedNode = f.Project.TreeViewItem
+            Find(Of TextBox)(f, "txtNotes").Text = "Typed"             ' still in its box
             Answering(Sub() MenuClick(f, "miFileClose"), "Cancel")
             Assert.NotNull(f.Project)
             Answering(Sub() MenuClick(f, "miFileExit"), "Cancel")
@@ -424,6 +424,10 @@ Public Class ProjectJobTests
             c1.Rename("Mine", True)
             Answering(Sub() Context(f, c1.TreeViewItem, "miCollectionRevertToBaseROM"), "Yes")
             Assert.Equal("Collection 2", c1.TreeViewItem.Text)
+            Context(f, c1.TreeViewItem, "miCollectionRename")             ' the parent holds it as such
+            Tree(f).Controls.OfType(Of TextBox)().Single().Text = "Mine"
+            Answering(Sub() c1.TreeViewItem.EndEdit(False))
+            Assert.Equal("Mine", c1.Name)
             Assert.Single(c1.Songs(0).Sequence)
             Assert.True(c1.Instruments(0).SoundFile Is c1.SoundFiles(0))
             Assert.True(c1.TreeViewItem.Nodes("Songs").Nodes(0).Tag Is c1.Songs(0))

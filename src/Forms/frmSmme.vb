@@ -220,6 +220,7 @@ Namespace Forms
         End Sub
 
         Private Function DirtyCheck() As Boolean
+            ProjectView.BeforeUnload()
             Select Case IsDirty
                 Case True
                     Select Case MsgBox("You have unsaved changes. Save now?", MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, "Unsaved Changes")

@@ -411,7 +411,9 @@ Public Class Collection
             For i As Integer = 0 To SoundFiles.Length - 1
                 If SoundFiles(i).Creation <> ProjectItemCreationTypes.Deleted Then
                     ' The key is the sample's NSPC index and the value is the absolute SPC address
-                    ' of its BRR data. Two sound files sharing an index make Add throw.
+                    ' of its BRR data. Two sound files sharing an index make Add throw. The data so
+                    ' far is checked first, as the address is a UInt16.
+                    If Not SkipSizeChecks Then AssertFit("Sample Data", m.Length, 19178)
                     SampleOffsetMap.Add(SoundFiles(i).NspcIndex, SoundTabl.MapEntry.SpcAddress + m.Position)
                     bw.Write(SoundFiles(i).BrrData)
                 End If

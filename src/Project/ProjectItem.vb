@@ -774,7 +774,10 @@ Public MustInherit Class ProjectItem
             SelectionIsDescendant = IsItemADescendant(ActiveItem)
         End If
 
+        Dim OldName As String = Name
         DeepCopyFromBaseItem()
+        ' The parent keeps this item under its name, as Rename does.
+        If ParentItem IsNot Nothing Then ChangeKeyPreserveOrder(ParentItem.ChildDict, OldName, Name)
 
         Project.RaiseHierarchyChanged(Me)
 
