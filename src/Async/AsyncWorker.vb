@@ -71,12 +71,13 @@ Public MustInherit Class AsyncWorker
     End Sub
 
     Public Sub CancelAndWait()
+        If Not State = WorkerStates.Running Then Exit Sub
         WorkerThread.Abort()
         ' Waits at most one second for the aborted thread to end.
         If Not WorkerThread.Join(1000) Then Throw New Exception("Could not abort thread???")
-        ' If the worker thread did not reach OnCancelled itself, Cancelled is raised here on the
-        ' calling thread.
-        If State <> WorkerStates.Cancelled Then OnCancelled()
+        ' If the worker thread did not reach OnCancelled, OnCompleted or OnFailed itself, Cancelled
+        ' is raised here on the calling thread.
+        If State = WorkerStates.Running Then OnCancelled()
     End Sub
 
     Public Sub Go()
@@ -94,6 +95,7 @@ Public MustInherit Class AsyncWorker
     Public Sub Go(ByVal Params As Object)
         If Not State = WorkerStates.NotStarted Then Exit Sub
 
+        Me._Params = Params
         Go()
     End Sub
 
