@@ -36,8 +36,12 @@ Public Class Counter(Of T)
     End Sub
 
     Private Sub Increment()
-        ' Steps through ULong. For example, a Counter(Of Byte) starting at 5 yields 5, 6, 7.
-        NextValue = CTypeDynamic(Of T)(CTypeDynamic(NextValue, GetType(ULong)) + 1)
+        ' Steps through Decimal, or the code point for Char. For example, a Counter(Of Byte) starting at 5 yields 5, 6, 7.
+        If GetType(T) Is GetType(Char) Then
+            NextValue = CTypeDynamic(Of T)(ChrW(AscW(CTypeDynamic(Of Char)(NextValue)) + 1))
+        Else
+            NextValue = CTypeDynamic(Of T)(CTypeDynamic(Of Decimal)(NextValue) + 1D)
+        End If
     End Sub
 
     Public Function GetNextValue() As T
