@@ -86,7 +86,7 @@ Namespace Configuration
         End Function
 
         Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
-            Return TypeDescriptor.GetProperties(Me, True)
+            Return Properties
         End Function
 
         ''' <summary>
