@@ -109,22 +109,22 @@ Namespace Controls
         End Property
         Public Overridable Property Param2() As Integer
             Set(value As Integer)
-                If SetWithDiff(ProjectEvent.Param1, value) Then
+                If SetWithDiff(ProjectEvent.Param2, value) Then
                     NotifyChange()
                 End If
             End Set
             Get
-                Return ProjectEvent.Param1
+                Return ProjectEvent.Param2
             End Get
         End Property
         Public Overridable Property Param3() As Integer
             Set(value As Integer)
-                If SetWithDiff(ProjectEvent.Param1, value) Then
+                If SetWithDiff(ProjectEvent.Param3, value) Then
                     NotifyChange()
                 End If
             End Set
             Get
-                Return ProjectEvent.Param1
+                Return ProjectEvent.Param3
             End Get
         End Property
         Public Overridable Property InstRef() As Instrument
@@ -143,7 +143,7 @@ Namespace Controls
         Private _Channel As Integer
         Public Overridable Property Channel() As Integer
             Set(value As Integer)
-                value = Math.Max(0, Math.Min(7, value))
+                _Channel = Math.Max(0, Math.Min(7, value))
             End Set
             Get
                 Return _Channel

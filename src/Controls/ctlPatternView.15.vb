@@ -856,7 +856,7 @@ Partial Public Class ctlPatternView
         Next _ProjectNote
 
         For Each _ProjectEvent As Project.Event In Pattern.Events
-            Dim evt As EventObject = New EventObject(_ProjectEvent)
+            Dim evt As EventObject = New EventObject(_ProjectEvent, Channel)
             AddEventObject(evt)
         Next 'Adds the Event object to the list
 
