@@ -26,6 +26,7 @@ Public Module ControlsGlobals
             Cursor.Draw(gfx, New Rectangle(0, 0, 32, 32))
         End If
         gfx.Flush()
+        gfx.Dispose()
         Return bmp
     End Function
 End Module
