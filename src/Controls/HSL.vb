@@ -15,7 +15,7 @@ Public Class HSL
     ''' </summary>
     Public Property L As Double
     ''' <summary>
-    ''' 0 TO 1 INCLUSIVE
+    ''' 0 TO 255 INCLUSIVE
     ''' </summary>
     Public Property A As Double
 
@@ -57,7 +57,7 @@ Public Class HSL
     End Sub
 
     Public Sub New(ByVal H As Double, ByVal S As Double, ByVal L As Double)
-        Me.New(H, S, L, 1)
+        Me.New(H, S, L, 255)
     End Sub
 
     Public Sub New(ByVal H As Double, ByVal S As Double, ByVal L As Double, ByVal A As Double)
