@@ -410,7 +410,12 @@ Namespace Controls
                 Return InnerList(index)
             End Get
             Set(value As NoteObject)
+                If SetNoteProperties Then
+                    If InnerList(index) IsNot Nothing Then InnerList(index).IsSelected = False
+                    If value IsNot Nothing Then value.IsSelected = True
+                End If
                 InnerList(index) = value
+                OnChange()
             End Set
         End Property
 
