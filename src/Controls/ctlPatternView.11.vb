@@ -142,12 +142,13 @@ Partial Public Class ctlPatternView
             Return Me._LocalCursor
         End Get
         Set(value As Cursor)
-            ' A local cursor clears any global cursor, so it takes effect at once. A global cursor
+            ' A local cursor takes effect at once unless a global cursor is set. A global cursor
             ' always wins over a local one until it is set to Nothing.
             Me._LocalCursor = value
-            Me._GlobalCursor = Nothing
 
-            If Me._LocalCursor Is Nothing Then
+            If Me._GlobalCursor IsNot Nothing Then
+                Me.Cursor = Me._GlobalCursor
+            ElseIf Me._LocalCursor Is Nothing Then
                 Me.Cursor = Cursors.Default
             Else
                 Me.Cursor = Me._LocalCursor
