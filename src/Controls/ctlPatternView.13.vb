@@ -312,13 +312,13 @@ Partial Class ctlPatternView
         ' NoteHeight 12 = 36 pixels.
         Dim Change As Integer = WheelDelta * SystemInformation.MouseWheelScrollLines * NoteHeight
         Dim NewValue As Integer = VertScrollbar.Value - Change
-        If NewValue > (VertScrollbar.Maximum - VertScrollbar.LargeChange) Then
-          NewValue = VertScrollbar.Maximum - VertScrollbar.LargeChange
+        If NewValue > (VertScrollbar.Maximum - VertScrollbar.LargeChange + 1) Then
+          NewValue = VertScrollbar.Maximum - VertScrollbar.LargeChange + 1
         ElseIf NewValue < VertScrollbar.Minimum Then
           NewValue = VertScrollbar.Minimum
         End If
         ' The clamp above can still leave NewValue below Minimum when LargeChange exceeds Maximum
-        ' minus Minimum. This guard then skips the assignment, because setting Value outside
+        ' minus Minimum plus one. This guard then skips the assignment, because setting Value outside
         ' Minimum..Maximum throws ArgumentOutOfRangeException.
         If NewValue >= VertScrollbar.Minimum And NewValue <= VertScrollbar.Maximum Then VertScrollbar.Value = NewValue
       End If
