@@ -47,7 +47,7 @@ Partial Public Class ctlPatternView
 
         SelectRect = Rectangle.Intersect(OuterRollRect, New Rectangle(SheetLengthGridEndX, OuterRollRect.Y, LastGridEndX - SheetLengthGridEndX, OuterRollRect.Height))
 
-        ThirdUnusedRect = Rectangle.Intersect(OuterRollRect, New Rectangle(LastGridEndX, OuterRollRect.Y, OuterRollRect.Width - LastGridEndX, OuterRollRect.Height))
+        ThirdUnusedRect = Rectangle.Intersect(OuterRollRect, New Rectangle(LastGridEndX, OuterRollRect.Y, OuterRollRect.Right - LastGridEndX, OuterRollRect.Height))
 
         Dim VisibleRoll As Rectangle = Rectangle.Union(RollRect, SelectRect)
 
