@@ -397,6 +397,7 @@ Partial Public Class ctlPatternView
     Public Sub PausePlayback()
         If IsPlaying Then
             StopTimer()
+            Globals.SoundPlayer.Stop()
             IsPlaying = False
         End If
 
@@ -535,9 +536,9 @@ Partial Public Class ctlPatternView
                 Exit For
             End If
 
-            ' The end is inclusive. A note at Tick 0 with Length 48 still matches at tick 48, so
-            ' with back-to-back notes the earlier one wins on the shared tick.
-            If (Ticks >= Note.Tick) AndAlso (Ticks <= Note.Tick + Note.Length) Then
+            ' The end is exclusive. A note at Tick 0 with Length 48 no longer matches at tick 48, so
+            ' with back-to-back notes the later one wins on the shared tick.
+            If (Ticks >= Note.Tick) AndAlso (Ticks < Note.Tick + Note.Length) Then
                 r = Note
                 Exit For
             End If
