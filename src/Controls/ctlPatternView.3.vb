@@ -121,6 +121,7 @@ Namespace Controls
             EventRect.Width = TextSize.Width + 7
             EventRect.Height = EventRowHeight
 
+            g.Dispose()
             Return TextSize.Width + 7
         End Function
 
@@ -138,7 +139,7 @@ Namespace Controls
                 ' The tick is set before UiLength is recomputed, because the length depends on the
                 ' distance from the new tick.
                 EvtObj.Tick = SetInstrumentForm.Time
-                EvtObj.UiLength = EventView_Instrument_GetEventUiLength(EvtObj)
+                EventView_Instrument_CalcUiLengths()
                 ProjectPattern.RaiseContentChanged()
                 InvalidateEventView()
             End If
@@ -155,7 +156,7 @@ Namespace Controls
             Dim EvtObj As EventObject
             Dim EventRect As Rectangle
             Dim Text As String
-            Dim TextWidth, i As Integer
+            Dim TextWidth, i, j, NextTick As Integer
             Dim Label As String
             Dim IsDropObject As Boolean
             Dim TextRect, ShadowRect As Rectangle
@@ -179,8 +180,8 @@ Namespace Controls
             If DropTeleObject Is Nothing Then
                 DropIndex = -1
             Else
-                ' DropIndex is the count before the append, so it points at the preview. Being
-                ' last, the preview itself has no width cap.
+                ' DropIndex is the count before the append, so it points at the preview. The
+                ' preview is capped by the nearest later event like any other event.
                 DropIndex = VisibleEvents.Count
                 VisibleEvents.Add(DropTeleObject)
             End If
@@ -200,13 +201,19 @@ Namespace Controls
                         Label = EvtObj.InstRef.GlobalName
                     End If
 
-                    If i >= VisibleEvents.Count - 1 Then
+                    NextTick = -1
+                    For j = 0 To VisibleEvents.Count - 1
+                        If VisibleEvents(j).Tick > EvtObj.Tick AndAlso (NextTick = -1 OrElse VisibleEvents(j).Tick < NextTick) Then
+                            NextTick = VisibleEvents(j).Tick
+                        End If
+                    Next
+
+                    If NextTick = -1 Then
                         MaxWidth = Integer.MaxValue
                     Else
-                        ' The width cap uses the next entry in VisibleEvents, not the nearest
-                        ' later tick. Because the drop preview is appended last, the last real
-                        ' event is capped by the preview's tick.
-                        TickDistance = VisibleEvents(i + 1).Tick - EvtObj.Tick
+                        ' The width cap uses the nearest later tick in VisibleEvents, which
+                        ' includes the drop preview, so a preview can cap a real event.
+                        TickDistance = NextTick - EvtObj.Tick
                         MaxWidth = CInt(TickDistance * TickWidth)
                     End If
 
@@ -214,9 +221,13 @@ Namespace Controls
                     MaxTextWidth = MaxWidth - 7
                     TextWidth = CInt(g.MeasureString(Text, EventTextFont).Width)
                     NeedsTrim = TextWidth > MaxTextWidth
-                    ' The box is sized from the untrimmed text. Trimming only affects the drawn
-                    ' string through TrimFormat.
-                    TextSize = g.MeasureString(Text, EventTextFont).ToSize()
+                    ' The box is sized from the trimmed text when trimming applies, the same way
+                    ' as the stored UiLength.
+                    If NeedsTrim Then
+                        TextSize = g.MeasureString(Text, EventTextFont, MaxTextWidth, TrimFormat).ToSize()
+                    Else
+                        TextSize = g.MeasureString(Text, EventTextFont).ToSize()
+                    End If
 
                     EventRect.X = CInt(EventViewRect.X + EvtObj.Tick * TickWidth - ScrollX + 1)
                     EventRect.Y = EventViewRect.Y + 1 + 4
@@ -294,6 +305,7 @@ Namespace Controls
                         DeleteObj = EventView_Instrument_EventHitTest(e.Location)
                         If DeleteObj IsNot Nothing Then
                             DeleteEventObject(DeleteObj)
+                            EventView_Instrument_CalcUiLengths()
                         End If
                     ' In any state other than Normal, a right click cancels the current operation
                     ' instead of deleting.
@@ -364,8 +376,8 @@ Namespace Controls
                     ProjectPattern.AddEvent(NewEvent)
 
                     NewEvtObj = New EventObject(NewEvent)
-                    NewEvtObj.UiLength = EventView_Instrument_GetEventUiLength(NewEvtObj)
                     AddEventObject(NewEvtObj)
+                    EventView_Instrument_CalcUiLengths()
                 End If
             End If
 
