@@ -39,7 +39,7 @@ Partial Public Class ctlPatternView
             Dim OldZoom As Double = _ZoomLevel
             ' The scroll value is read before AdjustScrollbars runs, which may change the range.
             ' With OldZoom 2, Value 4 and scroll 100, the ratio is 0.5 and the target is 50.
-            Dim Ratio As Double = OldZoom/Value, MiddleScrollFrom As Double = Ratio * HorzScrollbar.Value
+            Dim Ratio As Double = OldZoom/Math.Max(MinZoom, Math.Min(8, Value)), MiddleScrollFrom As Double = Ratio * HorzScrollbar.Value
 
             ' The stored zoom always stays within 0.25 to 8. The lower bound comes from MinZoom;
             ' the upper bound is a literal.
