@@ -676,7 +676,7 @@ Partial Public Class ctlPatternView
             ' The roll never ends below DefaultNumNotesOnRoll. It only grows upward when a note
             ' lies higher. The setter's stored value is not read here.
             If Notes Is Nothing OrElse Notes.Count = 0 Then Return DefaultNumNotesOnRoll
-            Return Math.Max(DefaultNumNotesOnRoll, Me.HighestNote)
+            Return Math.Max(DefaultNumNotesOnRoll, CShort(Me.HighestNote + 1))
         End Get
         Set(value As Short)
             _HighestNoteOnRoll = value
