@@ -426,7 +426,9 @@ Namespace Controls
             Get
                 ' Reading Handle creates the window handle if it does not exist yet. The size is
                 ' measured afresh on every call.
-                Return Graphics.FromHwnd(Handle).MeasureString(ModeShortString, EventModeButtonFont)
+                Using g = Graphics.FromHwnd(Handle)
+                    Return g.MeasureString(ModeShortString, EventModeButtonFont)
+                End Using
             End Get
         End Property
         <DesignerSerializationVisibilityAttribute(DesignerSerializationVisibility.Hidden)> _
