@@ -391,7 +391,7 @@ Partial Public Class ctlProjectTreeView
         For Each p As String In NodePaths
             Dim path As String
             If Me.Project IsNot Nothing Then path = Me.Project(p) Else path = p
-            Dim n As TreeNode = GetNodeFromPath(tvProjectTree, p)
+            Dim n As TreeNode = GetNodeFromPath(tvProjectTree, path)
             ' Paths that no longer match a node are skipped without error.
             If n IsNot Nothing Then n.Expand()
         Next
