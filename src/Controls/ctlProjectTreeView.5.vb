@@ -550,7 +550,7 @@ Partial Public Class ctlProjectTreeView
     ''' under the cursor as the target.
     ''' </summary>
     Private Sub tvProjectTreeOnDragOver(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles tvProjectTree.DragOver
-        Dim pLoc As Point = Me.PointToClient(New Point(e.X, e.Y))
+        Dim pLoc As Point = Me.tvProjectTree.PointToClient(New Point(e.X, e.Y))
         Dim tn As TreeNode = Me.tvProjectTree.GetNodeAt(pLoc)
 
         HightlightHoveredNode(tn)
@@ -561,7 +561,7 @@ Partial Public Class ctlProjectTreeView
         ' The highlight is cleared before the drop, because the drop may change the tree.
         HightlightHoveredNode(Nothing)
 
-        Dim pLoc As Point = Me.PointToClient(New Point(e.X, e.Y))
+        Dim pLoc As Point = Me.tvProjectTree.PointToClient(New Point(e.X, e.Y))
         Dim tn As TreeNode = Me.tvProjectTree.GetNodeAt(pLoc)
 
         DoItemDrop(e.Data, tn)
