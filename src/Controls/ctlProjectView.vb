@@ -128,6 +128,7 @@ Public Class ctlProjectView
         ' boxes first would lose them.
         BeforeUnload()
         ProjectObject = Nothing
+        RefreshValuesFromProject()
         Me.txtName.Clear()
         Me.txtAuthor.Clear()
         Me.txtNotes.Clear()
@@ -305,12 +306,12 @@ Public Class ctlProjectView
                         ProjectObject.IsDirty = True
                     End If
                 Case "txtBaseRom"
-                    Dim fiOld As New IO.FileInfo(ProjectObject.BaseRomPath)
-                    Dim fiNew As New IO.FileInfo(txtBaseRom.Text)
+                    Dim fiOld As IO.FileInfo = If(String.IsNullOrEmpty(ProjectObject.BaseRomPath), Nothing, New IO.FileInfo(ProjectObject.BaseRomPath))
+                    Dim fiNew As IO.FileInfo = If(String.IsNullOrEmpty(txtBaseRom.Text), Nothing, New IO.FileInfo(txtBaseRom.Text))
                     ' Full paths are compared case-insensitively. For example, "rom.smc" and
                     ' "ROM.SMC" in the same folder count as the same file, and so do a relative
                     ' path and the absolute path it resolves to.
-                    If fiOld IsNot Nothing AndAlso fiNew IsNot Nothing AndAlso fiOld.FullName.ToLower <> fiNew.FullName.ToLower Then
+                    If (fiOld Is Nothing) <> (fiNew Is Nothing) OrElse (fiOld IsNot Nothing AndAlso fiNew IsNot Nothing AndAlso fiOld.FullName.ToLower <> fiNew.FullName.ToLower) Then
                         ' Base ROM has changed.
                         DOCL("Base ROM changed", TraceCategories.Uncategorized)
                         ' An empty path clears the base ROM. Any other path must name an existing
@@ -349,6 +350,7 @@ Public Class ctlProjectView
 
 
     Private Sub btnBrowseBaseRom_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBrowseBaseRom.Click
+        If ProjectObject Is Nothing Then Return
         Using ofd As New OpenFileDialog
             Dim ProjectBaseRomPath As String = ProjectObject.BaseRomPath
             ' Opens in the current ROM's folder when it exists, otherwise in the last folder used
