@@ -188,7 +188,7 @@ Public Class ctlWaveView
     ''' Keeps the sample under client column ClientX fixed while zooming. FixedSample is taken
     ''' before the zoom changes, because XToSample reads the current SamplesPerPixel. With 10
     ''' samples per pixel, scroll 100 and ClientX 50, the fixed sample is 1500. After doubling the
-    ''' zoom it sits at x 300, so the scroll becomes 300 - 50 + 1 = 251.
+    ''' zoom it sits at x 300, so the scroll becomes 300 - 50 = 250.
     ''' </summary>
     Private Sub SetZoom(ByVal value As Single, ByVal ClientX As Integer)
         Dim OldZoomLevel As Single
@@ -203,7 +203,7 @@ Public Class ctlWaveView
             ' Must run before the scroll value is set, since MaxScroll depends on the Maximum and
             ' LargeChange recomputed here for the new zoom.
             CheckForScrollbar()
-            NewScrollValue = SampleToX(FixedSample) - ClientX + 1
+            NewScrollValue = SampleToX(FixedSample) - ClientX
             ' ScrollBar.Value throws ArgumentOutOfRangeException outside Minimum..Maximum, so the
             ' value is clamped to 0..MaxScroll first.
             HorzScrollbar.Value = Math.Max(0, Math.Min(MaxScroll, NewScrollValue))
@@ -399,15 +399,15 @@ Public Class ctlWaveView
         If CanSetLoopPoint AndAlso e.Button = System.Windows.Forms.MouseButtons.Right AndAlso Not ReadOnlyMode Then
             If Keyboard.CtrlKeyDown Then
                 ' IsLooped writes the field directly and raises nothing, so the Invalidate and
-                ' LoopChanged below cover this path.
+                ' LoopChanged that follow cover this path.
                 IsLooped = False
+                Me.Invalidate()
+                RaiseEvent LoopChanged(Me, EventArgs.Empty)
             Else
                 ' The click is rounded to the nearest sample, and the LoopSample setter then snaps
                 ' it to a multiple of 16.
                 LoopSample = ClientXToSample(e.Location.X, True)
             End If
-            Me.Invalidate()
-            RaiseEvent LoopChanged(Me, EventArgs.Empty)
         ElseIf e.Button = System.Windows.Forms.MouseButtons.Left Then
             RaiseEvent WaveClick(Me, EventArgs.Empty)
         End If
