@@ -6,7 +6,11 @@ Public Class frmPan
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
     Property Time() As UInt16
         Get
-            Return txtTime.Text
+            Dim Result As UInt16
+            If UInt16.TryParse(txtTime.Text, Result) Then Return Result
+            ' Digits only reach here, so a non-empty text is too large for UInt16.
+            If txtTime.Text.Length = 0 Then Return 0
+            Return UInt16.MaxValue
         End Get
         Set(ByVal value As UInt16)
             txtTime.Text = value
