@@ -57,7 +57,7 @@ Public Class frmSelectSheet
         Me.Mode = Mode
         Me.SelectedSheet = Nothing
         Me.SelectedIndex = -1
-        Me.JumpTimes = 0
+        Me.JumpTimes = Convert.ToInt32(nudJumpCount.Value)
 
         lvSheets.Items.Clear()
 
