@@ -20,9 +20,11 @@ Public Class frmSetInstrument
      System.ComponentModel.Browsable(False)> _
     Public Property Time() As UShort
         Get
-            ' Text must hold a whole number from 0 to 65535. Empty text or a larger number makes
-            ' this conversion throw.
-            Return CType(txtTime.Text, UShort)
+            Dim Result As UInt16
+            If UInt16.TryParse(txtTime.Text, Result) Then Return Result
+            ' Digits only reach here, so a non-empty text is too large for UInt16.
+            If txtTime.Text.Length = 0 Then Return 0
+            Return UInt16.MaxValue
         End Get
         Set(ByVal value As UShort)
             txtTime.Text = CStr(value)
@@ -47,7 +49,7 @@ Public Class frmSetInstrument
             For Each item As InstrumentComboBoxItem In cboInstrument.Items
                 If (item.Instrument.InstrumentId = -1 AndAlso value.InstrumentId = -1 _
                     AndAlso item.Instrument = value) OrElse _
-                    item.Instrument.InstrumentId = value.InstrumentId Then
+                    (value.InstrumentId <> -1 AndAlso item.Instrument.InstrumentId = value.InstrumentId) Then
                     cboInstrument.SelectedItem = item
                     Exit For
                 End If
