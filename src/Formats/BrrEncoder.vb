@@ -204,6 +204,7 @@ Public Class BrrEncoder
             ' wraps it modulo 256 so the following is not necessary.
             ' However, handle wrapping for cases of the input PCM being
             ' out of bounds.
+            delta = Math.Abs(output)
             If wrap_en And (delta > 16384) And (delta < 32768) Then
                 output -= 32768 * (output >> 24)
             End If
@@ -247,9 +248,9 @@ Public Class BrrEncoder
             uX = uX And &HF
             ' No more discard step here (see below).
             new_p2 = new_p1
-            ' Prediction and delta are summed at half scale, saturated, then doubled, so the error
-            ' below is measured against the unhalved PCM.
-            new_p1 = CLAMP_16(filtered + shifted_sample) * 2
+            ' Prediction and delta are summed at half scale, saturated, then doubled and wrapped to
+            ' 16 bits as the DSP does, so the error below is measured against the unhalved PCM.
+            new_p1 = (CInt(CLAMP_16(filtered + shifted_sample)) * 2 << 16) >> 16
 
             ' Square the deviation from the sample
             output = PCM_data(i) - new_p1
