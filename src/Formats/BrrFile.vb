@@ -60,7 +60,7 @@ Public Class BrrFile
     ''' </summary>
     Public Sub New(Data As Stream)
         Dim ReadData(8) As Byte
-        Dim BytesRead As UShort = 0
+        Dim BytesRead As Integer = 0
         Dim ReadLength As Integer
         Dim TempArr(1) As Short
         Dim DecArr() As Short
@@ -96,7 +96,7 @@ Public Class BrrFile
 
     Public Sub New(Data() As Byte)
         Dim ReadData() As Byte = Nothing
-        Dim BytesRead As UShort = 0
+        Dim BytesRead As Integer = 0
         Dim TempArr(1) As Short
         Dim DecArr() As Short
         Dim WaveList As New List(Of Short)
