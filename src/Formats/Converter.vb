@@ -47,7 +47,7 @@ Public Module Converter
         NspcDataToSpcFile(obj, Path)
     End Sub
     Public Sub ToSpcFile(obj As NspcData, Path As String, TemplateFile As String)
-        NspcDataToSpcFile(obj, Path, TemplateFile)
+        NspcDataToSpcFile(obj, Path, System.IO.File.ReadAllBytes(TemplateFile))
     End Sub
     Public Sub ToSpcFile(obj As NspcData, Path As String, SongIndex As Integer)
         NspcDataToSpcFile(obj, Path, SongIndex)
@@ -60,7 +60,10 @@ Public Module Converter
         Return NspcDataToSpcMemFile(obj)
     End Function
     Public Function ToSpcMemFile(obj As NspcData, TemplateFile As String) As Byte()
-        Return NspcDataToSpcMemFile(obj, TemplateFile)
+        Return NspcDataToSpcMemFile(obj, System.IO.File.ReadAllBytes(TemplateFile))
+    End Function
+    Public Function ToSpcMemFile(obj As NspcData, SongIndex As Integer) As Byte()
+        Return NspcDataToSpcMemFile(obj, SongIndex)
     End Function
 
     Public Function ToNspcCollection(obj As NspcState) As Music.Collection
@@ -206,7 +209,7 @@ Public Module Converter
 
             ' A block must end within RAM.Data. For example, address 0xFF00 with length 0x200 ends
             ' at 0x10100 and throws.
-            If RAM.Data.Length < b.MapEntry.SpcAddress + b.MapEntry.PayloadLength Then Throw New IndexOutOfRangeException
+            If RAM.Data.Length < CInt(b.MapEntry.SpcAddress) + b.MapEntry.PayloadLength Then Throw New IndexOutOfRangeException
 
             Globals.WriteBlock(RAM.Data, b.Data, b.MapEntry.SpcAddress, b.MapEntry.PayloadLength)
         Next
