@@ -15,9 +15,12 @@ Public Class InstReader
     Public Shared Function ReadFile(Path As String) As Sound.Instrument
         Dim S As New FileStream(Path, FileMode.Open)
 
-        Dim Inst = ReadData(S)
-
-        S.Close()
+        Dim Inst As Sound.Instrument
+        Try
+            Inst = ReadData(S)
+        Finally
+            S.Close()
+        End Try
 
         Return Inst
     End Function
@@ -43,8 +46,8 @@ Public Class InstReader
         Dim Fields As Byte = Reader.ReadByte()
         Dim BaseNote As Byte = Reader.ReadByte()
         Dim FineTune As Byte = Reader.ReadByte()
-        ' CByte throws OverflowException when the stored 16-bit value exceeds 255.
-        Dim CmileSamplesCount As Byte = CByte(Reader.ReadUInt16())
+        ' The count is stored as an unsigned 16-bit value.
+        Dim CmileSamplesCount As UInt16 = Reader.ReadUInt16()
         Dim EnvelopeBytes As Byte() = Reader.ReadBytes(5)
         Dim SampleBytes As Byte() = Reader.ReadBytes(CInt(Stream.Length - Stream.Position))
 
