@@ -19,9 +19,20 @@ Public Class WaveReader
     ''' </summary>
     Private Sub New(Path As String)
         Me.Path = Path
-        Me.FileStream = New FileStream(Path, FileMode.Open)
-        Me.Reader = New BinaryReader(Me.FileStream)
-        ReadFile()
+        Me.FileStream = New FileStream(Path, FileMode.Open, FileAccess.Read)
+        Try
+            Me.Reader = New BinaryReader(Me.FileStream)
+            ReadFile()
+        Finally
+            If Me.Reader IsNot Nothing Then
+                Me.Reader.Dispose()
+                Me.Reader = Nothing
+            End If
+            If Me.FileStream IsNot Nothing Then
+                Me.FileStream.Dispose()
+                Me.FileStream = Nothing
+            End If
+        End Try
     End Sub
 
     Private Sub ReadFile()
