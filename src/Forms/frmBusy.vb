@@ -44,15 +44,15 @@ Public Class frmBusy
     End Sub
 
     Private Sub frmBusy_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' While ShouldClose is True, every close request is refused. That includes the Cancel
+        ' While ShouldClose is False, every close request is refused. That includes the Cancel
         ' button's DialogResult when the form is shown modally.
-        If ShouldClose Then
+        If Not ShouldClose Then
             e.Cancel = True
         End If
     End Sub
 
     Private Sub frmBusy_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Cleared on each Load so a reshown form can be closed again.
+        ' Cleared on each Load so a reshown form waits for ShouldClose again before closing.
         ShouldClose = False
     End Sub
 
