@@ -131,6 +131,10 @@ Public Class frmDebugCompression
         AddHandler Application.Idle, AddressOf OnIdle
     End Sub
 
+    Private Sub frmDebugCompression_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        RemoveHandler Application.Idle, AddressOf OnIdle
+    End Sub
+
     Private Sub lvCompDebug_ItemSelectionChanged(sender As Object, e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles lvCompDebug.ItemSelectionChanged
         SignalHandleSelections()
     End Sub
