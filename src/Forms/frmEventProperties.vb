@@ -37,7 +37,7 @@ Public Class frmEventProperties
     ''' </summary>
     Public Shadows Function ShowDialog(ByRef Props As EventProperties) As System.Windows.Forms.DialogResult
         Properties = Props.MakeCopy
-        Dim result As DialogResult = MyBase.ShowDialog(Props)
+        Dim result As DialogResult = MyBase.ShowDialog()
         ' Merging runs after the modal loop returns, so the edits reach Props in one step.
         If result = Windows.Forms.DialogResult.OK Then Props.MergeFrom(Properties)
         Return result
