@@ -23,7 +23,7 @@ Public Class frmTestSampleStream
     End Sub
     ''' <summary>
     ''' Called from FormClosing, from the Dispose override and from btnDispose, so it can run more
-    ''' than once. PM is not cleared afterwards.
+    ''' than once. PM is cleared afterwards.
     ''' </summary>
     Private Sub MyDispose()
         DOCL("frmTestSampleStream.MyDispose", TraceCategories.ObjectLifetime)
@@ -33,6 +33,7 @@ Public Class frmTestSampleStream
                 PM.Renderer.EndPlaybackThread()
             End If
             PM.Dispose()
+            PM = Nothing
         End If
     End Sub
 
