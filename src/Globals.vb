@@ -1981,8 +1981,8 @@ Public Module Globals
             Dim LoadBuffer2(65536 - 1) As Byte
             Try
                 While FileLen1 > 0 AndAlso FileLen2 > 0
-                    Dim bytesRead1 As Integer = fs1.Read(LoadBuffer1, FilePos1, Math.Min(65536, FileLen1))
-                    Dim bytesRead2 As Integer = fs2.Read(LoadBuffer2, FilePos2, Math.Min(65536, FileLen2))
+                    Dim bytesRead1 As Integer = fs1.Read(LoadBuffer1, 0, Math.Min(65536, FileLen1))
+                    Dim bytesRead2 As Integer = fs2.Read(LoadBuffer2, 0, Math.Min(65536, FileLen2))
                     ' Both streams are read the same amounts, so unequal read counts are reported
                     ' as an exception rather than as a difference.
                     If bytesRead1 <> bytesRead2 Then
