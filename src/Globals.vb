@@ -2026,9 +2026,9 @@ Public Module Globals
     Public Sub ThreadCleanup()
         If Not ExtraThreads Is Nothing Then
             For Each thread In ExtraThreads.ToArray
-                ' Any state other than Running, including sleeping or not yet started, removes the
-                ' thread. The loop runs over a copy, so removing entries is allowed.
-                If thread Is Nothing OrElse Not thread.ThreadState = Threading.ThreadState.Running Then
+                ' A thread that is no longer alive, or not yet started, is removed. The loop runs
+                ' over a copy, so removing entries is allowed.
+                If thread Is Nothing OrElse Not thread.IsAlive Then
                     ExtraThreads.Remove(thread)
                 End If
             Next

@@ -58,7 +58,7 @@ Public Module Main
                 For Each t In ExtraThreads
                     ' Only threads still running are aborted; finished or unstarted threads are
                     ' skipped.
-                    If t IsNot Nothing AndAlso t.ThreadState = Threading.ThreadState.Running Then
+                    If t IsNot Nothing AndAlso t.IsAlive Then
                         t.Abort()
                     End If
                 Next
