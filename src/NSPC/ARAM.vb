@@ -122,7 +122,7 @@ Public Class ARAM
             tolog = False
             MsgBox("GetEnumerator(Of Byte) reached. This is unexpected and might be bad.")
         End If
-        Return _Data.GetEnumerator
+        Return DirectCast(_Data, IEnumerable(Of Byte)).GetEnumerator()
     End Function
 
     Public Function IndexOf(item As Byte) As Integer Implements IList(Of Byte).IndexOf
