@@ -231,6 +231,10 @@ Public Class Compressor
         If BestArray IsNot Nothing Then
             SegmentsToCompress = New Dictionary(Of Byte(), List(Of UShort))(Common.ByteArrayComparer.Default)
             SegmentsToCompress.Add(BestArray, VariableQuickTable(BestArray))
+            SegmentsToCompress2 = New List(Of Common.DataMarker)
+            For Each Marker As UShort In VariableQuickTable(BestArray)
+                SegmentsToCompress2.Add(New Common.DataMarker(Marker, CUShort(BestArray.Length)))
+            Next
             ApplyCompression()
         End If
     End Sub
@@ -664,6 +668,7 @@ Public Class Compressor
                 ' Each target is parsed up to the next higher target, or to the block end for the
                 ' last one.
                 For Each ao As UShort In AllSeqOffsets
+                    If InstructionsByAddress.ContainsKey(ao) Then Continue For
                     Dim pos As Integer = AllSeqOffsets.IndexOf(ao)
                     Dim Length As UShort = CUShort(CUShort(BlockAddress + BlockLength) - ao)
                     Dim ub As UShort = CUShort(BlockAddress + BlockLength)
