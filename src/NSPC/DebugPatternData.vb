@@ -136,7 +136,7 @@ Namespace NSPC
             ' there, and it is used to turn subroutine addresses into buffer indexes. It is 256
             ' when parsing an SPC file with its header left in place. It is 0 when the buffer is
             ' the bare 64 KiB memory image, where index and address coincide.
-            Dim DiffSpcAddrOffset As Integer = CInt(Offset - SpcAddress)
+            Dim DiffSpcAddrOffset As Integer = CInt(Offset) - CInt(SpcAddress)
 
             Dim OffsetOffset As Integer = 0 - DiffSpcAddrOffset
 
@@ -353,6 +353,7 @@ Namespace NSPC
             ''' </summary>
             Default Public ReadOnly Property TotalTicks(ByVal StartingNoteLength As Integer, TimesToRun As Integer) As Integer
                 Get
+                    If TimesToRun = 0 Then Return 0
                     If SetsNoteLength Then
                         ' Worked example of the timing formula. StartingLengthMultiplier counts
                         ' the timed events that come before the subroutine's first length byte. On
