@@ -175,7 +175,7 @@ Namespace NSPC.Instructions
                     Commands.FastForwardOff,
                     Commands.FastForwardOn,
                     Commands.Invalid
-                    Return 1
+                    Return 0
                 Case Else
                     Throw New ArgumentOutOfRangeException
             End Select
