@@ -46,14 +46,14 @@ Public Class AddressMap
         Next
 
         For Each ar In ApuRam
-            If SpcAddress >= ar.SpcAddress And SpcAddress < (ar.SpcAddress + ar.PayloadLength) Then
+            If SpcAddress >= ar.SpcAddress And SpcAddress < (CInt(ar.SpcAddress) + ar.PayloadLength) Then
                 Dim cr = CUShort(SpcAddress - ar.SpcAddress)
                 Return ar.RomPayloadOffset + cr
             End If
         Next
 
         For Each cr In CmnRam
-            If SpcAddress >= cr.SpcAddress And SpcAddress < (cr.SpcAddress + cr.PayloadLength) Then
+            If SpcAddress >= cr.SpcAddress And SpcAddress < (CInt(cr.SpcAddress) + cr.PayloadLength) Then
                 Dim ar = CUShort(SpcAddress - cr.SpcAddress)
                 Return cr.RomPayloadOffset + ar
             End If
@@ -112,7 +112,7 @@ Public Class AddressMap
     ''' </summary>
     Public Sub Remove(ByVal Entry As AddressMapEntry)
         If AddressesBySpc.ContainsKey(Entry.SpcAddress) Then AddressesBySpc.Remove(Entry.SpcAddress)
-        If AddressesByRomBlock.ContainsKey(Entry.RomBlockAddress) Then AddressesByRomBlock.Remove(Entry.RomBlockAddress)
+        If AddressesByRomBlock.ContainsKey(Entry.RomBlockAddress) AndAlso AddressesByRomBlock(Entry.RomBlockAddress) Is Entry Then AddressesByRomBlock.Remove(Entry.RomBlockAddress)
         If AddressList.Contains(Entry) Then AddressList.Remove(Entry)
     End Sub
     Public Sub RemoveBySPC(ByVal SpcAddress As UInt16)
