@@ -202,7 +202,10 @@ Namespace NSPC
                     If Status IsNot Nothing Then Status(String.Format("Compressing collection {0} ({1} of {2})", i + 1, NumCompressed + 1, NumToCompress))
                     ' RecalcRanges is False so that ranges are recomputed once at the end rather
                     ' than after every collection.
-                    If CompressCollection(i, False) > OriginalLengths(i) Then Return False
+                    If CompressCollection(i, False) > OriginalLengths(i) Then
+                        CalculateRanges()
+                        Return False
+                    End If
                     NumCompressed += 1
                 End If
             Next
@@ -337,6 +340,10 @@ Namespace NSPC
                 ' Compact offsets advance by CalcedRomLength. A mismatch with the real byte count
                 ' would misplace every following collection.
                 If Length <> Collections(i).CalcedRomLength Then Throw New Exception("Calced ROM length doesn't match length of data")
+                If Compact AndAlso NextOffset - FirstOffset + Length > AvailableSize Then
+                    MsgBox("Cannot export in compact alignment mode because the collections don't fit in the available space.", MsgBoxStyle.Critical)
+                    Return Nothing
+                End If
                 DataDeltas.Add(New DataDelta(DataDeltaOffset, DataDelta))
 
                 If Compact Then
