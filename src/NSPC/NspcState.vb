@@ -123,6 +123,7 @@ Namespace NSPC
             ' routine is parsed only once.
             If dict.ContainsKey(Address) Then
                 TickLength = dict(Address).TickLength
+                Globals.TraceMethodEnd2()
                 Return dict(Address)
             End If
 
