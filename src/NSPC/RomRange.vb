@@ -106,7 +106,7 @@ Namespace NSPC
 
         Public Overrides Function ToString() As String
             ' The end shown is exclusive (start + Length), unlike the inclusive Contains checks.
-            Return LoROMStart.ToString("X6") & "-" & (LoROMStart + Length).ToString("X6") & " <=> " & m_SpcStart.ToString("X4") & "-" & CUShort(m_SpcStart + Length).ToString("X4") & " [" & Length.ToString & " bytes]"
+            Return LoROMStart.ToString("X6") & "-" & (LoROMStart + Length).ToString("X6") & " <=> " & m_SpcStart.ToString("X4") & "-" & (CUInt(m_SpcStart) + Length).ToString("X4") & " [" & Length.ToString & " bytes]"
         End Function
 
     End Class
