@@ -34,6 +34,8 @@ Namespace Project
         Public Sub DoAction(Action As Action)
             If Project Is Nothing Then Return
 
+            ' If the saved state sits in the redo history, the new action makes it unreachable.
+            If UndoStack.Count < CleanOffset Then CleanOffset = -1
             Dim actRec As New ActionRecord() With {.Action = Action}
             UndoStack.Push(actRec)
             ' A new action invalidates redo history, so it must follow the push.
