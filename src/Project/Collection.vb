@@ -543,16 +543,16 @@ Public Class Collection
                 ' MaxID, so their slot is filled by a neighbour's entry.
                 If ins.HasSoundFile Then
                     InstrumentMap.Add(ins.NspcIndex, ins)
+                    If LastID = -1 Then
+                        LastID = ins.NspcIndex
+                    Else
+                        If LastID < ins.NspcIndex Then
+                            LastID = ins.NspcIndex
+                        End If
+                    End If
                 End If
                 If ins.NspcIndex > MaxID Then
                     MaxID = ins.NspcIndex
-                End If
-                If LastID = -1 Then
-                    LastID = ins.NspcIndex
-                Else
-                    If LastID < ins.NspcIndex Then
-                        LastID = ins.NspcIndex
-                    End If
                 End If
             Next
             ' Same gap filling as the sample table. A missing index takes the nearest lower
@@ -674,10 +674,18 @@ Public Class Collection
                 Next
                 If ms.SequenceLoopIndex <> -1 Then
                     ' The loop-back is a 0x00FF word followed by the absolute address of the
-                    ' target entry. The target is counted in 2-byte steps from the start of this
-                    ' song's list.
+                    ' target entry. The target is counted from the start of this song's list,
+                    ' using the size of each entry written before it.
+                    Dim LoopTargetOffset As Integer = 0
+                    For i As Integer = 0 To ms.SequenceLoopIndex - 1
+                        If ms.Sequence(i).Type = SequenceItem.SequenceItemTypes.PlaySheetN Then
+                            LoopTargetOffset += 4
+                        Else
+                            LoopTargetOffset += 2
+                        End If
+                    Next
                     bw.Write(CType(&HFF, UInt16))
-                    bw.Write(CType(AlldSond.MapEntry.SpcAddress + SheetTableOffset + (ms.SequenceLoopIndex * 2), UInt16))
+                    bw.Write(CType(AlldSond.MapEntry.SpcAddress + SheetTableOffset + LoopTargetOffset, UInt16))
                 End If
                 ' A 0 word ends the song's sequence list.
                 bw.Write(CType(0, UInt16))
