@@ -639,8 +639,8 @@ Public Class PatternByTimeStep
             '  notevaluechange, and adjust transposition if notes get too high/too low
 
             Dim outernoteindex As Integer = 0
-            If Pattern.Notes.Count > 0 Then
-                prevvolring = Pattern.Notes(0).VolRingByte
+            If .Pattern.Notes.Count > 0 Then
+                prevvolring = .Pattern.Notes(0).VolRingByte
             Else
                 ' This default is used when the pattern has no notes.
                 prevvolring = &H7F 'default volring
