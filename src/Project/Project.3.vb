@@ -159,7 +159,20 @@ Namespace Project
                     End Select
                 Next
                 For Each Evt As [Event] In OldStartEvents
-                    FirstPattern.AddEvent(Evt)
+                    Dim NeedEvent As Boolean = True
+                    Select Case Evt.EventType
+                        Case EventTypes.SongVolume
+                            NeedEvent = NeedSongVolume
+                        Case EventTypes.Tempo
+                            NeedEvent = NeedTempo
+                        Case EventTypes.EchoSources
+                            NeedEvent = NeedEchoSources
+                        Case EventTypes.EchoParams
+                            NeedEvent = NeedEchoParams
+                        Case EventTypes.PercussionBase
+                            NeedEvent = NeedPercussionBase
+                    End Select
+                    If NeedEvent Then FirstPattern.AddEvent(Evt)
                 Next
             End If
 
@@ -397,10 +410,12 @@ Namespace Project
             NewP.ProjectFolder = IO.Path.GetDirectoryName(ProjectFilePath)
 
             'Read project file
-            Dim stream As New FileStream(ProjectFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            Dim reader As New BinaryReader(stream)
-            NewP.ReadFromProjectFile(reader)
-            reader.Close()
+            Using stream As New FileStream(ProjectFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                Using reader As New BinaryReader(stream)
+                    NewP.ReadFromProjectFile(reader)
+                    reader.Close()
+                End Using
+            End Using
             NewP.IsNew = False
             ' A flag set while reading makes the project start dirty. It is cleared here, so it
             ' takes effect only once, on this load.
