@@ -768,8 +768,11 @@ Namespace Project
             ' out other openers while writing.
             Dim fs As New FileStream(Path, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
             Dim bw As New BinaryWriter(fs)
-            WriteToProjectFile(bw)
-            bw.Close()
+            Try
+                WriteToProjectFile(bw)
+            Finally
+                bw.Close()
+            End Try
             ' The stored filename and folder, and the new and dirty flags, change only after the
             ' write returns. A save that throws leaves them as they were.
             Me.ProjectFilename = ProjectFilename
