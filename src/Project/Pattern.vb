@@ -619,6 +619,12 @@ Public Class PatternByTimeStep
             For Each itie As ImItemRest In restitems
                 .TSIDict(itie.Tick).ImNote = itie
             Next
+            ' A percussion hit plays for its whole step, so it takes the step's note slot.
+            For Each evt In .Pattern.Events
+                If evt.EventType = EventTypes.Percussion AndAlso .TSIDict.ContainsKey(evt.Tick) Then
+                    .TSIDict(evt.Tick).ImNote = Nothing
+                End If
+            Next
 
             ' These are note values in timestep order, used as the lookahead when choosing
             ' transposes.

@@ -274,7 +274,7 @@ Namespace Project
                             ' list, so a tie makes the open note longer. With NoteLength 24, the
                             ' run Note, Tie, Rest starts the note at 0 and gives it length 48.
                             If Not CurrentNote Is Nothing Then
-                                If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Stop}.Contains(nspcInstruction.Command) Then
+                                If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Percussion, NSPC.Instructions.Commands.Stop}.Contains(nspcInstruction.Command) Then
                                     CurrentNote.Length = CurrentTick - CurrentNote.Tick
                                     CurrentNote = Nothing
                                 End If
@@ -613,9 +613,9 @@ Namespace Project
                                     Throw New Exception("Unknown NSPC instruction")
                             End Select
 
-                            ' Only Note, Rest and Tie use up time. Every other command sits at the
-                            ' tick where it is read, so several events can share one tick.
-                            If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Tie}.Contains(nspcInstruction.Command) Then
+                            ' Only Note, Rest, Tie and Percussion use up time. Every other command sits
+                            ' at the tick where it is read, so several events can share one tick.
+                            If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Tie, NSPC.Instructions.Commands.Percussion}.Contains(nspcInstruction.Command) Then
                                 CurrentPitchslideStartTime = CurrentTick
                                 CurrentTick += DefaultLength
                             End If

@@ -18,6 +18,7 @@ Partial Public Class Project
 
 		'open rom
 		Dim rom As New SmRom(BaseRomPath)
+		Try
 
 		'set author
 		Author = Globals.GlobalConfig.Author
@@ -380,11 +381,11 @@ Partial Public Class Project
 
 							'stop a previous note?
 							If nspcCurrentNote IsNot Nothing Then
-								' An open note ends at the next Note, Rest or Stop. A Tie does not
+								' An open note ends at the next Note, Rest, Percussion or Stop. A Tie does not
 								' end it, so ties lengthen the note. For example, a note at tick 0
 								' with length 24 followed by one tie, then a note at tick 48, gets
 								' length 48.
-								If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Stop}.Contains(nspcInstruction.Command) Then
+								If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Percussion, NSPC.Instructions.Commands.Stop}.Contains(nspcInstruction.Command) Then
 									nspcCurrentNote.Length = nspcNextTick - nspcCurrentNote.Tick
 									nspcCurrentNote = Nothing
 								End If
@@ -450,6 +451,7 @@ Partial Public Class Project
 									evt.EventType = EventTypes.Percussion
 									evt.Tick = nspcNextTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.Percussion)
+									evt.Param1 = c.Index
 									' The percussion instrument is the current base plus the
 									' index, looked up only in this collection. For example, base
 									' 24 and index 3 give instrument 27. A missing key throws, and
@@ -705,7 +707,7 @@ Partial Public Class Project
 									Dim evt As New [Event](newPattern)
 									evt.EventType = EventTypes.SlidePitch
 									' Unlike the other events, this one is placed at the tick
-									' where the last Note, Rest or Tie started, not at the next
+									' where the last Note, Rest, Tie or Percussion started, not at the next
 									' tick.
 									evt.Tick = nspcLastNoteTick
 									Dim c = DirectCast(nspcInstruction, NSPC.Instructions.PitchSlide)
@@ -738,7 +740,7 @@ Partial Public Class Project
 							End Select
 
 							'next tick
-							If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Tie}.Contains(nspcInstruction.Command) Then
+							If {NSPC.Instructions.Commands.Note, NSPC.Instructions.Commands.Rest, NSPC.Instructions.Commands.Tie, NSPC.Instructions.Commands.Percussion}.Contains(nspcInstruction.Command) Then
 								nspcLastNoteTick = nspcNextTick
 								nspcNextTick += nspcNoteLength
 							End If
@@ -817,8 +819,10 @@ Partial Public Class Project
 		'add collections list
 		Collections = GetChildrenOfType(Of Collection)()
 
+		Finally
 		'close
 		rom.Close()
+		End Try
 
 		'delete unused items if configured
 		If Globals.GlobalConfig.ImportDeleteUnused Then DeleteAllUnusedItems()
