@@ -69,10 +69,9 @@ Public Class Sheet
             Return _TicksPerMeasure
         End Get
         Set(ByVal value As Integer)
+            ' Checked before the value is stored.
+            If value < 4 Then Throw New Exception("invalid ticks per measure")
             If Globals.SetWithDiff(_TicksPerMeasure, value) Then
-                ' Runs only when the value differs from the current one, and after it has been
-                ' stored.
-                If value < 4 Then Throw New Exception("invalid ticks per measure")
                 Me.RaiseContentChanged()
             End If
         End Set
@@ -392,7 +391,7 @@ Public Class Sheet
         With Copy
             .Project = Project
             .ParentItem = Song
-            .ParentFileIndex = Song.ParentFileIndex
+            .ParentFileIndex = Song.FileIndex
             ._Length = Me._Length
             ._NspcAddress = Me._NspcAddress
             ._NspcIndex = Me._NspcIndex
