@@ -1971,7 +1971,7 @@ Public Module Globals
     Public Function AreFilesIdentical(ByVal Path1 As String, ByVal Path2 As String) As Boolean
         ' Files of different lengths return False without being opened.
         If FileLen(Path1) <> FileLen(Path2) Then Return False
-        Using fs1 As New IO.FileStream(Path1, IO.FileMode.Open), fs2 As New IO.FileStream(Path2, IO.FileMode.Open)
+        Using fs1 As New IO.FileStream(Path1, IO.FileMode.Open, IO.FileAccess.Read), fs2 As New IO.FileStream(Path2, IO.FileMode.Open, IO.FileAccess.Read)
             'Assume that both files have the same length since FileLen checked
             Dim FileLen1 As Long = fs1.Length
             Dim FileLen2 As Long = fs2.Length

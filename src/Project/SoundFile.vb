@@ -402,11 +402,12 @@ Public Class SoundFile
                 Throw New Exception("Unknown sound format")
         End Select
 
-        IsLoaded = True
+        IsLoaded = If(IsBRR(), _BrrData IsNot Nothing, _WaveData IsNot Nothing)
     End Sub
     Private Sub ConvertData()
         If Not IsInited Then Exit Sub
         If Not IsLoaded Then LoadData()
+        If Not IsLoaded Then Exit Sub
         If IsBRR() Then
             ConvertBrrToWave()
         Else
@@ -921,9 +922,8 @@ Public Class SoundFile
     Public Shared Function GetSoundFileType(ByVal Path As String) As SoundFileTypes
         Dim fs As FileStream = Nothing
         Try
-            ' FileMode.Open without a FileAccess opens for read and write, so a read-only or
-            ' locked file reports FileUnknown.
-            fs = New FileStream(Path, FileMode.Open)
+            ' The file is opened for reading only and shares access with other processes.
+            fs = New FileStream(Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         Catch ex As Exception
             Return SoundFileTypes.FileUnknown
         End Try
