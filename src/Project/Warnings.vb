@@ -11,7 +11,8 @@ Public Class Warnings
     ''' <summary>Returns whether there are un-unacknowledged warnings on the Project.</summary>
     Public ReadOnly Property HasWarnings As Boolean
         Get
-            ' Items is only set by Check, so Check must have run before this property is read.
+            ' Items is only set by Check, so Check is run first if it has not run yet.
+            If Not Checked Then Check()
             For Each w As Warning In Items
                 If w.ProjectItem.IsCompletelyUnmodified AndAlso SkipUnmodified Then Continue For
                 Return True
