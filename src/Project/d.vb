@@ -317,6 +317,7 @@ Namespace Project
             Dim FilenameOnly = IO.Path.GetFileName(Filename).ToLower
 
             ' The count is clamped at zero, so extra decrements cannot make it negative.
+            If Not Me.FileRefCounts.ContainsKey(FilenameOnly) Then Return True
             Me.FileRefCounts(FilenameOnly) -= 1
             If Me.FileRefCounts(FilenameOnly) < 0 Then
                 Me.FileRefCounts(FilenameOnly) = 0
