@@ -46,7 +46,7 @@ Public Class MultiAddressMap
 
     Public ReadOnly Property RomLastAddress As Nullable(Of Integer)
         Get
-            If _RomBaseOffset.HasValue Then
+            If RomLastOffset.HasValue Then
 
                 Return SnesRom.OffsetToLoROM(CUInt(RomLastOffset))
             End If
