@@ -139,9 +139,10 @@ Public Class SnesRom
             Me.Reader = New IO.BinaryReader(Me.Stream)
             _PositionStack = New Stack(Of Integer)
         Catch ex As Exception
-            ' A failure while opening or hashing closes what was opened; the constructor does not
-            ' rethrow it.
+            ' A failure while opening or hashing closes what was opened and is passed on to the
+            ' caller.
             Close()
+            Throw
         End Try
 
     End Sub
