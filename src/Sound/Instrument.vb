@@ -32,6 +32,7 @@ Namespace Sound
                 Me.HasADSR = False
             Else
                 Me.IsLooped = True
+                Me.HasADSR = True
                 Me.LoopPoint = LoopPoint
                 If ADSR Is Nothing Then
                     Me.ADSR = Globals.DefaultADSR
