@@ -135,6 +135,9 @@ Namespace Sound
             Else
                 ' Requests one 1600-sample block. A shorter result means the note has run out.
                 Data = Me.PlayingNote.GetData(CInt(Me.Renderer.CurrentTimestamp), 1600, Me.Renderer.Format)
+                If Data Is Nothing Then
+                    Data = New Short() {}
+                End If
                 Dim SilenceToAdd As Integer = 1600 - Data.Length
                 ' Pads the block with silence and drops the note, so the next hit writes plain
                 ' silence. For example, 1200 returned samples get 400 samples of silence.
