@@ -46,8 +46,8 @@ Public Module TestingModule
 
     Dim r1 = Math.Log(x1, 2)    '5 [not OK in net 3.5]
 
-    Dim r2 = Math.Log(x2) / 2.718281828459045
-    Dim r3 = Math.Log(x3) / 2.718281828459045
+    Dim r2 = Math.Log(x2) / Math.Log(2)
+    Dim r3 = Math.Log(x3) / Math.Log(2)
 
     Dim i = 1
   End Sub
@@ -261,7 +261,7 @@ Public Module TestingModule
     ' which is 1674 bytes. The D5B008 dump uses a fixed length instead.
     File.WriteAllBytes("D4F468.brr", ROM.GetBytes(Snes.SnesRom.LoROMToOffset(&HD4F468UI), CInt(&HD4FAF2UI) - CInt(&HD4F468UI)))
     File.WriteAllBytes("D4FAF2.brr", ROM.GetBytes(Snes.SnesRom.LoROMToOffset(&HD4FAF2UI), CInt(&HD4FD95UI) - CInt(&HD4FAF2UI)))
-    File.WriteAllBytes("D4FD95.brr", ROM.GetBytes(Snes.SnesRom.LoROMToOffset(&HD4FD95UI), CInt(&HD59118UI) - CInt(&HD4FD95UI)))
+    File.WriteAllBytes("D4FD95.brr", ROM.GetBytes(Snes.SnesRom.LoROMToOffset(&HD4FD95UI), CInt(Snes.SnesRom.LoROMToOffset(&HD59118UI)) - CInt(Snes.SnesRom.LoROMToOffset(&HD4FD95UI))))
     File.WriteAllBytes("D59118.brr", ROM.GetBytes(Snes.SnesRom.LoROMToOffset(&HD59118UI), CInt(&HD5A5DFUI) - CInt(&HD59118UI)))
     File.WriteAllBytes("D5A5DF.brr", ROM.GetBytes(Snes.SnesRom.LoROMToOffset(&HD5A5DFUI), CInt(&HD5B008UI) - CInt(&HD5A5DFUI)))
     File.WriteAllBytes("D5B008.brr", ROM.GetBytes(Snes.SnesRom.LoROMToOffset(&HD5B008UI), 306))
