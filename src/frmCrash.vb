@@ -14,5 +14,6 @@ Public Class frmCrash
         CrashForm.rtbCrash.Text = Text
         ' Modal, so the caller waits until the window is closed.
         CrashForm.ShowDialog()
+        CrashForm.Dispose()
     End Sub
 End Class
