@@ -64,9 +64,14 @@ Namespace Formats
         ''' </summary>
         Public Sub New(ByVal Path As String)
             Me.Path = Path
-            FileStream = New FileStream(Path, FileMode.Open)
+            FileStream = New FileStream(Path, FileMode.Open, FileAccess.Read)
             Reader = New BinaryReader(FileStream)
-            ReadFile()
+            Try
+                ReadFile()
+            Catch
+                FileStream.Dispose()
+                Throw
+            End Try
         End Sub
 
         Public Function Get16BitSamples() As Short()
