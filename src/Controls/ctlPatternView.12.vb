@@ -216,6 +216,7 @@ Namespace Controls
             Me._EventGrabOffset.X = 0
             Me._EventGrabOffset.Y = 0
             Me.GlobalCursor = Nothing
+            If EventViewMode = EventViewModes.Instrument Then EventView_Instrument_CalcUiLengths()
             Me.AdjustScrollbars()
             Me.InvalidateOuterRoll()
         End Sub
