@@ -169,6 +169,16 @@ Public Class PatternViewTests
             ' Moved before the pan event: the pattern and the view keep their events in tick order.
             Assert.Equal({0, 6, 12}, Pat.Events.Select(Function(e) e.Tick))
             Assert.Equal({0, 6, 12}, v.EventObjects.Select(Function(o) o.Tick))
+
+            ' A cleared time box reads as tick 0, and a number past the last tick as the last tick.
+            Using Answer(Of frmPan)(Sub(d) d.Controls.Find("txtTime", True)(0).Text = "")
+                v.EventView_Pan_OpenDialog(v.EventObjects.Single(Function(o) o.ProjectEvent Is PanEvt))
+            End Using
+            Assert.Equal(0, PanEvt.Tick)
+            Using Answer(Of frmEventByteValue)(Sub(d) d.Controls.Find("txtTime", True)(0).Text = "70000")
+                v.EventView_ChannelVolume_OpenDialog(v.EventObjects.Single(Function(o) o.ProjectEvent Is VolEvt))
+            End Using
+            Assert.Equal(65535, VolEvt.Tick)
         Finally
             v.FindForm().Dispose()
         End Try

@@ -43,6 +43,13 @@ Public Class SoundFileTests
                 Dim Tone2 = c1.SoundFiles.Last()
                 Assert.Equal(("tone2", "tone2.wav"), (Tone2.Name, Tone2.Filename))
                 Assert.Equal(New Short() {0, 8192, -8192}, Tone2.WaveData)
+                ' A loud wave encodes, and the same file over 64 KiB imported again reuses the project's copy.
+                Dim Loud = Path.Combine(src, "loud.wav")
+                WriteWave(Loud, Enumerable.Range(0, 70000).Select(Function(i) CByte(128 + 127 * Math.Sin(i * 0.5))).ToArray())
+                tv.ImportSoundFileToCollection(c1, Loud)
+                Assert.Equal(39384, c1.SoundFiles.Last().BrrData.Length)
+                ProjectJobTests.Answering(Sub() tv.ImportSoundFileToCollection(P.Collections(2), Loud))
+                Assert.Equal("loud.wav", P.Collections(2).SoundFiles.Last().Filename)
             End Using
         Finally
             Directory.Delete(d, True) : Directory.Delete(src, True)
