@@ -68,6 +68,16 @@ Public Class ExportTests
             ' the song alone: table -> song at 582A playing its sheet (at 5830) twice, then end
             Assert.Equal(New Byte() {&H2A, &H58, 2, 0, &H30, &H58, 0, 0, &H40, &H58}, ram.Skip(&H5828).Take(10))
             Assert.Equal(5, ram(&HF4))                                 ' first song of a non-common set
+
+            ' A loop back to the entry after the repeated sheet points at that entry.
+            Dim Song = P.Collections(1).Songs(1)
+            Song.AddSequenceItem(New SequenceItem(Song.Sheets(0)))
+            Song.SetSequenceLoopIndex(1)
+            Using tv As New Controls.ctlProjectTreeView
+                tv.ExportSpcFile(Song, path)
+            End Using
+            ram = File.ReadAllBytes(path).Skip(&H100).Take(&H10000).ToArray()
+            Assert.Equal(New Byte() {&H2A, &H58, 2, 0, &H36, &H58, &H36, &H58, &HFF, 0, &H2E, &H58}, ram.Skip(&H5828).Take(12))
         Finally
             File.Delete(path)
         End Try
