@@ -56,6 +56,13 @@ Public Class PlaybackTests
             Assert.True(Globals.SoundPlayer.PlayedSampleCounter > 0)
             Assert.True(v.PlaybackMarkerTime > 0)
 
+            ' A pause holds the sound with the marker, and play goes on from there.
+            v.PausePlayback()
+            Dim Held = Globals.SoundPlayer.PlayedSampleCounter
+            Pump(100)
+            Assert.Equal(Held, Globals.SoundPlayer.PlayedSampleCounter)
+            v.StartPlayback(True)
+
             ' The pattern is 48 ticks, about 0.4 s at the default tempo: the marker's end stops
             ' playback and unloads the player.
             Pump(500)
