@@ -1971,7 +1971,7 @@ Public Module Globals
     Public Function AreFilesIdentical(ByVal Path1 As String, ByVal Path2 As String) As Boolean
         ' Files of different lengths return False without being opened.
         If FileLen(Path1) <> FileLen(Path2) Then Return False
-        Using fs1 As New IO.FileStream(Path1, IO.FileMode.Open), fs2 As New IO.FileStream(Path2, IO.FileMode.Open)
+        Using fs1 As New IO.FileStream(Path1, IO.FileMode.Open, IO.FileAccess.Read), fs2 As New IO.FileStream(Path2, IO.FileMode.Open, IO.FileAccess.Read)
             'Assume that both files have the same length since FileLen checked
             Dim FileLen1 As Long = fs1.Length
             Dim FileLen2 As Long = fs2.Length
@@ -1981,8 +1981,8 @@ Public Module Globals
             Dim LoadBuffer2(65536 - 1) As Byte
             Try
                 While FileLen1 > 0 AndAlso FileLen2 > 0
-                    Dim bytesRead1 As Integer = fs1.Read(LoadBuffer1, FilePos1, Math.Min(65536, FileLen1))
-                    Dim bytesRead2 As Integer = fs2.Read(LoadBuffer2, FilePos2, Math.Min(65536, FileLen2))
+                    Dim bytesRead1 As Integer = fs1.Read(LoadBuffer1, 0, Math.Min(65536, FileLen1))
+                    Dim bytesRead2 As Integer = fs2.Read(LoadBuffer2, 0, Math.Min(65536, FileLen2))
                     ' Both streams are read the same amounts, so unequal read counts are reported
                     ' as an exception rather than as a difference.
                     If bytesRead1 <> bytesRead2 Then
@@ -2026,9 +2026,9 @@ Public Module Globals
     Public Sub ThreadCleanup()
         If Not ExtraThreads Is Nothing Then
             For Each thread In ExtraThreads.ToArray
-                ' Any state other than Running, including sleeping or not yet started, removes the
-                ' thread. The loop runs over a copy, so removing entries is allowed.
-                If thread Is Nothing OrElse Not thread.ThreadState = Threading.ThreadState.Running Then
+                ' A thread that is no longer alive, or not yet started, is removed. The loop runs
+                ' over a copy, so removing entries is allowed.
+                If thread Is Nothing OrElse Not thread.IsAlive Then
                     ExtraThreads.Remove(thread)
                 End If
             Next

@@ -47,7 +47,7 @@ Partial Public Class ctlPatternView
 
         SelectRect = Rectangle.Intersect(OuterRollRect, New Rectangle(SheetLengthGridEndX, OuterRollRect.Y, LastGridEndX - SheetLengthGridEndX, OuterRollRect.Height))
 
-        ThirdUnusedRect = Rectangle.Intersect(OuterRollRect, New Rectangle(LastGridEndX, OuterRollRect.Y, OuterRollRect.Width - LastGridEndX, OuterRollRect.Height))
+        ThirdUnusedRect = Rectangle.Intersect(OuterRollRect, New Rectangle(LastGridEndX, OuterRollRect.Y, OuterRollRect.Right - LastGridEndX, OuterRollRect.Height))
 
         Dim VisibleRoll As Rectangle = Rectangle.Union(RollRect, SelectRect)
 
@@ -856,7 +856,7 @@ Partial Public Class ctlPatternView
         Next _ProjectNote
 
         For Each _ProjectEvent As Project.Event In Pattern.Events
-            Dim evt As EventObject = New EventObject(_ProjectEvent)
+            Dim evt As EventObject = New EventObject(_ProjectEvent, Channel)
             AddEventObject(evt)
         Next 'Adds the Event object to the list
 

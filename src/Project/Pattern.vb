@@ -619,6 +619,12 @@ Public Class PatternByTimeStep
             For Each itie As ImItemRest In restitems
                 .TSIDict(itie.Tick).ImNote = itie
             Next
+            ' A percussion hit plays for its whole step, so it takes the step's note slot.
+            For Each evt In .Pattern.Events
+                If evt.EventType = EventTypes.Percussion AndAlso .TSIDict.ContainsKey(evt.Tick) Then
+                    .TSIDict(evt.Tick).ImNote = Nothing
+                End If
+            Next
 
             ' These are note values in timestep order, used as the lookahead when choosing
             ' transposes.
@@ -639,8 +645,8 @@ Public Class PatternByTimeStep
             '  notevaluechange, and adjust transposition if notes get too high/too low
 
             Dim outernoteindex As Integer = 0
-            If Pattern.Notes.Count > 0 Then
-                prevvolring = Pattern.Notes(0).VolRingByte
+            If .Pattern.Notes.Count > 0 Then
+                prevvolring = .Pattern.Notes(0).VolRingByte
             Else
                 ' This default is used when the pattern has no notes.
                 prevvolring = &H7F 'default volring
