@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports SMME.Controls
 
 ''' <summary>
-''' Playback (issue 7) through the views' own commands and handlers, over the stand-in emulator
+''' Playback through the views' own commands and handlers, over the stand-in emulator
 ''' and sound device. Mouse presses go through the controls' own OnMouseDown/OnMouseUp.
 ''' </summary>
 Public Class PlaybackTests

@@ -5,7 +5,7 @@ Imports SMME.Configuration
 Imports SMME.Forms
 
 ''' <summary>
-''' Startup (issue 8): App_Init, frmSmme's Load with the base-ROM check, Options, Check for
+''' Startup: App_Init, frmSmme's Load with the base-ROM check, Options, Check for
 ''' Updates. The modal dialogs are answered from a timer, as a person would. Settings live in the
 ''' registry Mono emulates; each test puts back what it found there.
 ''' </summary>
