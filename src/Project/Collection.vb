@@ -341,24 +341,24 @@ Public Class Collection
         Dim Instruments As Instrument()
         Dim SoundFiles As SoundFile()
 #Region "NoteLengthTable"
-        Dim NaveTabl As NSPC.NspcBlock
+        Dim NoteLengthTableBlock As NSPC.NspcBlock
 #End Region
-#Region "SoundTabl"
+#Region "SampleDataBlock"
         '19178 unreserved
-        Dim SoundTabl As NSPC.NspcBlock
+        Dim SampleDataBlock As NSPC.NspcBlock
         Dim SampleOffsetMap As Dictionary(Of Integer, UInt16)
 #End Region
-#Region "SampTabl"
+#Region "SampleTableBlock"
         '64 unreserved
-        Dim SampTabl As NSPC.NspcBlock
+        Dim SampleTableBlock As NSPC.NspcBlock
 #End Region
-#Region "InstTabl"
+#Region "InstrumentTableBlock"
         '90 unreserved
-        Dim InstTabl As NSPC.NspcBlock
+        Dim InstrumentTableBlock As NSPC.NspcBlock
 #End Region
-#Region "AlldSond"
+#Region "SongDataBlock"
         '4863
-        Dim AlldSond As NSPC.NspcBlock
+        Dim SongDataBlock As NSPC.NspcBlock
 #End Region
         If SingleSong = -1 Then
             Songs = Me.NonDeletedSongs
@@ -371,11 +371,11 @@ Public Class Collection
         SoundFiles = Me.NonDeletedSoundFiles
 #Region "Basic prep work"
 
-        NaveTabl = New NSPC.NspcBlock
-        SoundTabl = New NSPC.NspcBlock
-        SampTabl = New NSPC.NspcBlock
-        InstTabl = New NSPC.NspcBlock
-        AlldSond = New NSPC.NspcBlock
+        NoteLengthTableBlock = New NSPC.NspcBlock
+        SampleDataBlock = New NSPC.NspcBlock
+        SampleTableBlock = New NSPC.NspcBlock
+        InstrumentTableBlock = New NSPC.NspcBlock
+        SongDataBlock = New NSPC.NspcBlock
 
         SampleOffsetMap = New Dictionary(Of Integer, UInt16)
 
@@ -383,30 +383,30 @@ Public Class Collection
             Status("Writing ...")
         End If
 #End Region
-#Region "Write NaveTabl"
+#Region "Write NoteLengthTableBlock"
         ' The ring table is written before the volume table. Together they must fit in 24 bytes.
         Using m As New MemoryStream, bw As New BinaryWriter(m)
-            NaveTabl.MapEntry.FromCommonData = Me.IsCommon
-            NaveTabl.MapEntry.SpcAddress = &H5800
+            NoteLengthTableBlock.MapEntry.FromCommonData = Me.IsCommon
+            NoteLengthTableBlock.MapEntry.SpcAddress = &H5800
             bw.Write(Me.NoteRingTable)
             bw.Write(Me.NoteVolumeTable)
-            NaveTabl.Data = m.ToArray
-            NaveTabl.MapEntry.PayloadLength = m.Length
+            NoteLengthTableBlock.Data = m.ToArray
+            NoteLengthTableBlock.MapEntry.PayloadLength = m.Length
         End Using
         If Not SkipSizeChecks Then
-            AssertFit("Note Length Table", NaveTabl.MapEntry.PayloadLength, 24)
+            AssertFit("Note Length Table", NoteLengthTableBlock.MapEntry.PayloadLength, 24)
         End If
 #End Region
-#Region "Write SoundTabl"
+#Region "Write SampleDataBlock"
         If Not (Status Is Nothing) Then
             Status("Writing ...")
         End If
         Using m As New MemoryStream, bw As New BinaryWriter(m)
-            SoundTabl.MapEntry.FromCommonData = Me.IsCommon
+            SampleDataBlock.MapEntry.FromCommonData = Me.IsCommon
             If Me.IsCommon Then
-                SoundTabl.MapEntry.SpcAddress = &H6E00
+                SampleDataBlock.MapEntry.SpcAddress = &H6E00
             Else
-                SoundTabl.MapEntry.SpcAddress = &HB516
+                SampleDataBlock.MapEntry.SpcAddress = &HB516
             End If
             For i As Integer = 0 To SoundFiles.Length - 1
                 If SoundFiles(i).Creation <> ProjectItemCreationTypes.Deleted Then
@@ -414,36 +414,36 @@ Public Class Collection
                     ' of its BRR data. Two sound files sharing an index make Add throw. The data so
                     ' far is checked first, as the address is a UInt16.
                     If Not SkipSizeChecks Then AssertFit("Sample Data", m.Length, 19178)
-                    SampleOffsetMap.Add(SoundFiles(i).NspcIndex, SoundTabl.MapEntry.SpcAddress + m.Position)
+                    SampleOffsetMap.Add(SoundFiles(i).NspcIndex, SampleDataBlock.MapEntry.SpcAddress + m.Position)
                     bw.Write(SoundFiles(i).BrrData)
                 End If
             Next
             ' Pads with 0xFF so the block ends on a 16-byte SPC boundary. For example, &HB516 +
             ' 100 ends at &HB57A, which is 10 mod 16, so (16 - 10) Mod 16 = 6 bytes are added. The
             ' outer Mod 16 makes an already aligned end add 0 bytes rather than 16.
-            For i As Integer = 0 To ((16 - ((SoundTabl.MapEntry.SpcAddress + m.Position) Mod 16)) Mod 16) - 1
+            For i As Integer = 0 To ((16 - ((SampleDataBlock.MapEntry.SpcAddress + m.Position) Mod 16)) Mod 16) - 1
                 bw.Write(CType(&HFF, Byte))
             Next
             ' Checked before PayloadLength (a UInt16) takes the length.
             If Not SkipSizeChecks Then
                 AssertFit("Sample Data", m.Length, 19178)
             End If
-            SoundTabl.Data = m.ToArray
-            SoundTabl.MapEntry.PayloadLength = m.Length
+            SampleDataBlock.Data = m.ToArray
+            SampleDataBlock.MapEntry.PayloadLength = m.Length
             bw.Close()
         End Using
 #End Region
-#Region "Write SampTabl"
+#Region "Write SampleTableBlock"
         If Not (Status Is Nothing) Then
             Status("Writing ...")
         End If
 
         Using m As New MemoryStream, bw As New BinaryWriter(m)
-            SampTabl.MapEntry.FromCommonData = Me.IsCommon
+            SampleTableBlock.MapEntry.FromCommonData = Me.IsCommon
             If IsCommon Then
-                SampTabl.MapEntry.SpcAddress = &H6D00
+                SampleTableBlock.MapEntry.SpcAddress = &H6D00
             Else
-                SampTabl.MapEntry.SpcAddress = &H6D60
+                SampleTableBlock.MapEntry.SpcAddress = &H6D60
             End If
             Dim SoundFileMap As New Dictionary(Of Integer, SoundFile)
             Dim LastID As Integer = -1
@@ -472,15 +472,15 @@ Public Class Collection
             Next
             ' Fills every gap from FirstIDIndex up to MaxID so the table has no holes. A missing
             ' index reuses the nearest lower present entry. If FirstIDIndex itself is missing, it
-            ' reuses the highest index, because LastWeights starts at LastID. For example, indices
+            ' reuses the highest index, because LastPresentIndex starts at LastID. For example, indices
             ' 24 and 26 give 24, 24, 26, and indices 25 and 27 give 27, 25, 25, 27.
             If MaxID <> -1 AndAlso LastID <> -1 Then
-                Dim LastWeights As Integer = LastID
+                Dim LastPresentIndex As Integer = LastID
                 For i As Integer = FirstIDIndex To MaxID
                     If Not SoundFileMap.ContainsKey(i) Then
-                        SoundFileMap.Add(i, SoundFileMap(LastWeights))
+                        SoundFileMap.Add(i, SoundFileMap(LastPresentIndex))
                     Else
-                        LastWeights = i
+                        LastPresentIndex = i
                     End If
                 Next
             End If
@@ -505,28 +505,28 @@ Public Class Collection
                 End If
                 bw.Write(LoopLoc)
             Next
-            For i As Integer = 0 To ((16 - ((SampTabl.MapEntry.SpcAddress + m.Position) Mod 16)) Mod 16) - 1
+            For i As Integer = 0 To ((16 - ((SampleTableBlock.MapEntry.SpcAddress + m.Position) Mod 16)) Mod 16) - 1
                 bw.Write(CType(&HFF, Byte))
             Next
-            SampTabl.Data = m.ToArray
-            SampTabl.MapEntry.PayloadLength = m.Length
+            SampleTableBlock.Data = m.ToArray
+            SampleTableBlock.MapEntry.PayloadLength = m.Length
             bw.Close()
         End Using
         If Not SkipSizeChecks Then
-            AssertFit("Sample Table", SampTabl.MapEntry.PayloadLength, 64)
+            AssertFit("Sample Table", SampleTableBlock.MapEntry.PayloadLength, 64)
         End If
 #End Region
-#Region "Write InstTabl"
+#Region "Write InstrumentTableBlock"
         If Not (Status Is Nothing) Then
             Status("Writing ...")
         End If
 
         Using m As New MemoryStream, bw As New BinaryWriter(m)
-            InstTabl.MapEntry.FromCommonData = Me.IsCommon
+            InstrumentTableBlock.MapEntry.FromCommonData = Me.IsCommon
             If Me.IsCommon Then
-                InstTabl.MapEntry.SpcAddress = &H6C00
+                InstrumentTableBlock.MapEntry.SpcAddress = &H6C00
             Else
-                InstTabl.MapEntry.SpcAddress = &H6C90
+                InstrumentTableBlock.MapEntry.SpcAddress = &H6C90
             End If
             Dim InstrumentMap As New Dictionary(Of Integer, Instrument)
             Dim MaxID As Integer = -1
@@ -558,12 +558,12 @@ Public Class Collection
             ' Same gap filling as the sample table. A missing index takes the nearest lower
             ' instrument, or the highest one when FirstIDIndex is missing.
             If MaxID <> -1 AndAlso LastID <> -1 Then
-                Dim LastWeights As Integer = LastID
+                Dim LastPresentIndex As Integer = LastID
                 For i As Integer = FirstIDIndex To MaxID
                     If Not InstrumentMap.ContainsKey(i) Then
-                        InstrumentMap.Add(i, InstrumentMap(LastWeights))
+                        InstrumentMap.Add(i, InstrumentMap(LastPresentIndex))
                     Else
-                        LastWeights = i
+                        LastPresentIndex = i
                     End If
                 Next
             End If
@@ -575,24 +575,24 @@ Public Class Collection
                 bw.Write(inst.MakeGainByte)
                 bw.Write(inst.MakePitchWord)
             Next
-            InstTabl.Data = m.ToArray
-            InstTabl.MapEntry.PayloadLength = m.Length
+            InstrumentTableBlock.Data = m.ToArray
+            InstrumentTableBlock.MapEntry.PayloadLength = m.Length
             bw.Close()
         End Using
         If Not SkipSizeChecks Then
-            AssertFit("Instrument Table", InstTabl.MapEntry.PayloadLength, 90)
+            AssertFit("Instrument Table", InstrumentTableBlock.MapEntry.PayloadLength, 90)
         End If
 #End Region
-#Region "Write AlldSond"
+#Region "Write SongDataBlock"
         If Not (Status Is Nothing) Then
             Status("Writing ...")
         End If
         Using m As New MemoryStream, bw As New BinaryWriter(m)
-            AlldSond.MapEntry.FromCommonData = Me.IsCommon
+            SongDataBlock.MapEntry.FromCommonData = Me.IsCommon
             If Me.IsCommon Then
-                AlldSond.MapEntry.SpcAddress = &H5820
+                SongDataBlock.MapEntry.SpcAddress = &H5820
             Else
-                AlldSond.MapEntry.SpcAddress = &H5828
+                SongDataBlock.MapEntry.SpcAddress = &H5828
             End If
             ' The array has Songs.Length + 1 elements because VB array bounds are inclusive. Only
             ' the first Songs.Length are written out.
@@ -659,7 +659,7 @@ Public Class Collection
                     Dim ShtOffset As UInt16 = SheetInstanceOffsets + (y * 16)
                     ' Sheet addresses are absolute SPC addresses. Sheet indices are renumbered
                     ' from 0 in array order on every export.
-                    sht.NspcAddress = AlldSond.MapEntry.SpcAddress + ShtOffset
+                    sht.NspcAddress = SongDataBlock.MapEntry.SpcAddress + ShtOffset
                     sht.NspcIndex = y
                 Next
                 For i As Integer = 0 To ms.Sequence.Count - 1
@@ -685,7 +685,7 @@ Public Class Collection
                         End If
                     Next
                     bw.Write(CType(&HFF, UInt16))
-                    bw.Write(CType(AlldSond.MapEntry.SpcAddress + SheetTableOffset + LoopTargetOffset, UInt16))
+                    bw.Write(CType(SongDataBlock.MapEntry.SpcAddress + SheetTableOffset + LoopTargetOffset, UInt16))
                 End If
                 ' A 0 word ends the song's sequence list.
                 bw.Write(CType(0, UInt16))
@@ -708,7 +708,7 @@ Public Class Collection
                         If pt.Creation <> ProjectItemCreationTypes.Deleted Then
                             ' If two patterns share a channel, both are written, but only the
                             ' later one's address is kept.
-                            Offsets(pt.Channel) = m.Position + AlldSond.MapEntry.SpcAddress
+                            Offsets(pt.Channel) = m.Position + SongDataBlock.MapEntry.SpcAddress
                             Dim bt As PatternByTimeStep = PatternByTimeStep.BuildFromPattern(pt)
                             For Each ts In bt.TSIDict.Values
                                 For Each pi In ts.AllItems()
@@ -740,52 +740,52 @@ Public Class Collection
             ' offset of the song.
             m.Position = 0
             For i As Integer = 0 To Songs.Length - 1
-                bw.Write(CType(SongOffsets(i) + AlldSond.MapEntry.SpcAddress, UInt16))
+                bw.Write(CType(SongOffsets(i) + SongDataBlock.MapEntry.SpcAddress, UInt16))
             Next
             PopPosition(m)
-            AlldSond.Data = m.ToArray
-            AlldSond.MapEntry.PayloadLength = m.Length
+            SongDataBlock.Data = m.ToArray
+            SongDataBlock.MapEntry.PayloadLength = m.Length
             bw.Close()
         End Using
         ' &H12FF is 4863, the same limit asserted below, so compression runs only when the raw
         ' data would not fit. The compressed block replaces the raw one and is checked against the
         ' same limit.
-        If AlldSond.MapEntry.PayloadLength > &H12FF Then
+        If SongDataBlock.MapEntry.PayloadLength > &H12FF Then
             If Not (Status Is Nothing) Then
                 Status("Compressing song data...")
             End If
-            Dim Comp As New NSPC.Compression.Compressor(AlldSond)
+            Dim Comp As New NSPC.Compression.Compressor(SongDataBlock)
             Comp.Prep()
             Comp.GoUsingVQT()
-            AlldSond = Comp.CompressedBlock
+            SongDataBlock = Comp.CompressedBlock
         End If
         If Not SkipSizeChecks Then
-            AssertFit("Song Data", AlldSond.MapEntry.PayloadLength, 4863)
+            AssertFit("Song Data", SongDataBlock.MapEntry.PayloadLength, 4863)
         End If
 #End Region
-        ' ROM order is SampTabl, SoundTabl, InstTabl, NaveTabl, AlldSond, which differs from the
+        ' ROM order is SampleTableBlock, SampleDataBlock, InstrumentTableBlock, NoteLengthTableBlock, SongDataBlock, which differs from the
         ' build order. Each block starts where the previous block's BlockLength ends.
         CurrentRomOffset = RomOffset
         Result.RomAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
-        SampTabl.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
-        Result.Blocks.Add(SampTabl)
-        CurrentRomOffset += SampTabl.MapEntry.BlockLength
+        SampleTableBlock.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
+        Result.Blocks.Add(SampleTableBlock)
+        CurrentRomOffset += SampleTableBlock.MapEntry.BlockLength
 
-        SoundTabl.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
-        Result.Blocks.Add(SoundTabl)
-        CurrentRomOffset += SoundTabl.MapEntry.BlockLength
+        SampleDataBlock.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
+        Result.Blocks.Add(SampleDataBlock)
+        CurrentRomOffset += SampleDataBlock.MapEntry.BlockLength
 
-        InstTabl.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
-        Result.Blocks.Add(InstTabl)
-        CurrentRomOffset += InstTabl.MapEntry.BlockLength
+        InstrumentTableBlock.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
+        Result.Blocks.Add(InstrumentTableBlock)
+        CurrentRomOffset += InstrumentTableBlock.MapEntry.BlockLength
 
-        NaveTabl.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
-        Result.Blocks.Add(NaveTabl)
-        CurrentRomOffset += NaveTabl.MapEntry.BlockLength
+        NoteLengthTableBlock.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
+        Result.Blocks.Add(NoteLengthTableBlock)
+        CurrentRomOffset += NoteLengthTableBlock.MapEntry.BlockLength
 
-        AlldSond.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
-        Result.Blocks.Add(AlldSond)
-        CurrentRomOffset += AlldSond.MapEntry.BlockLength
+        SongDataBlock.MapEntry.RomBlockAddress = Snes.SnesRom.OffsetToLoROM(CurrentRomOffset)
+        Result.Blocks.Add(SongDataBlock)
+        CurrentRomOffset += SongDataBlock.MapEntry.BlockLength
 
         ' This must equal CalcedRomLength or the export throws.
         Result.RomLength = CurrentRomOffset - RomOffset + 4
