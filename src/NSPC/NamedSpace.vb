@@ -38,24 +38,24 @@ Public Class AddressMap
     ''' &amp;H10000, PayloadLength &amp;H100; &amp;H2010 gives &amp;H10004 + &amp;H10 = &amp;H10014.
     ''' </summary>
     Public Function CalcRomOffset(ByVal SpcAddress As UInt16) As UInt32
-        Dim ApuRam As New List(Of AddressMapEntry)
-        Dim CmnRam As New List(Of AddressMapEntry)
+        Dim NonCommonEntries As New List(Of AddressMapEntry)
+        Dim CommonEntries As New List(Of AddressMapEntry)
 
         For Each a In AddressList
-            If a.FromCommonData Then CmnRam.Add(a) Else ApuRam.Add(a)
+            If a.FromCommonData Then CommonEntries.Add(a) Else NonCommonEntries.Add(a)
         Next
 
-        For Each ar In ApuRam
-            If SpcAddress >= ar.SpcAddress And SpcAddress < (CInt(ar.SpcAddress) + ar.PayloadLength) Then
-                Dim cr = CUShort(SpcAddress - ar.SpcAddress)
-                Return ar.RomPayloadOffset + cr
+        For Each entry In NonCommonEntries
+            If SpcAddress >= entry.SpcAddress And SpcAddress < (CInt(entry.SpcAddress) + entry.PayloadLength) Then
+                Dim offset = CUShort(SpcAddress - entry.SpcAddress)
+                Return entry.RomPayloadOffset + offset
             End If
         Next
 
-        For Each cr In CmnRam
-            If SpcAddress >= cr.SpcAddress And SpcAddress < (CInt(cr.SpcAddress) + cr.PayloadLength) Then
-                Dim ar = CUShort(SpcAddress - cr.SpcAddress)
-                Return cr.RomPayloadOffset + ar
+        For Each entry In CommonEntries
+            If SpcAddress >= entry.SpcAddress And SpcAddress < (CInt(entry.SpcAddress) + entry.PayloadLength) Then
+                Dim offset = CUShort(SpcAddress - entry.SpcAddress)
+                Return entry.RomPayloadOffset + offset
             End If
         Next
 
