@@ -243,32 +243,32 @@ Partial Public Class ctlPatternView
 
             ' The setter returns early when both the old and new forms are Nothing, or when they
             ' are the same form. Handlers are only rewired when the host actually changes.
-            Dim cbc1 As Boolean = (Me._HostForm Is Nothing)
-            Dim cbc2 As Boolean = (value Is Nothing)
+            Dim OldIsNothing As Boolean = (Me._HostForm Is Nothing)
+            Dim NewIsNothing As Boolean = (value Is Nothing)
 
-            Dim newForm As Boolean
-            If cbc1 <> cbc2 Then
-                newForm = False
+            Dim IsSameForm As Boolean
+            If OldIsNothing <> NewIsNothing Then
+                IsSameForm = False
             Else
-                If cbc1 = True And cbc2 = True Then
-                    newForm = True
+                If OldIsNothing = True And NewIsNothing = True Then
+                    IsSameForm = True
                 Else
                     If Me._HostForm.Equals(value) OrElse Object.ReferenceEquals(Me._HostForm, value) Then
-                        newForm = True
+                        IsSameForm = True
                     Else
-                        newForm = False
+                        IsSameForm = False
                     End If
                 End If
             End If
 
-            If newForm = True Then Exit Property
+            If IsSameForm = True Then Exit Property
 
             ' The old handlers must be detached while _HostForm still refers to the old form.
             ' Handlers are attached again only when the new form is not Nothing.
             Me.ResetHostHandlers()
             Me._HostForm = value
 
-            If cbc2 = False Then Me.SetHostHandlers()
+            If NewIsNothing = False Then Me.SetHostHandlers()
 
         End Set
     End Property

@@ -400,9 +400,8 @@ Public Class Instrument
     ''' Builds a throwaway song around this instrument playing NoteValue at Volume and exports that.
     ''' </summary>
     Public Function ExportSpcData(ByVal NoteValue As Integer, ByVal Volume As Integer) As Byte()
-        Dim Prj As Song = Project.MakeTempProjectForInstrument(Me, NoteValue, Volume)
-        Dim spc As Byte() = Prj.ExportSpcDataNoPreExport()
-        Return spc
+        Dim TempSong As Song = Project.MakeTempProjectForInstrument(Me, NoteValue, Volume)
+        Return TempSong.ExportSpcDataNoPreExport()
     End Function
 
 
