@@ -66,7 +66,7 @@ Public Class PatternViewTests
         Try
             ' The pencil's cursor comes from the resource bytes even where user32 is missing.
             v.Hover(48 + 24 * 16 + 4, 303 - 16 * 4 + 8)
-            Assert.Same(CType(PRCURS.Cur_Pencil, Cursor), v.Cursor)
+            Assert.Same(CType(PatternViewCursors.Cur_Pencil, Cursor), v.Cursor)
             v.Press(MouseButtons.Left, 48 + 24 * 16 + 4, 303 - 16 * 4 + 8) ' tick 24, four rows above C3
             Assert.Equal(2, Pat.Notes.Count)
             Dim Added = Pat.Notes.Single(Function(n) n.Tick <> 0)

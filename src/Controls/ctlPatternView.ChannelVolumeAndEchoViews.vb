@@ -293,17 +293,17 @@ Namespace Controls
                 Dim ks As ModKeyStates = GetModKeyState()
 
                 If ks = ModKeyStates.Ctrl Then
-                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PRCURS.Cur_PencilPlus", TraceCategories.Cursor)
-                    LocalCursor = PRCURS.Cur_PencilPlus
+                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilPlus", TraceCategories.Cursor)
+                    LocalCursor = PatternViewCursors.Cur_PencilPlus
                 ElseIf ks = ModKeyStates.Shift Then
-                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PRCURS.Cur_PencilMinus", TraceCategories.Cursor)
-                    LocalCursor = PRCURS.Cur_PencilMinus
+                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilMinus", TraceCategories.Cursor)
+                    LocalCursor = PatternViewCursors.Cur_PencilMinus
                 ElseIf ks = ModKeyStates.Alt Then
-                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PRCURS.Cur_PencilEllipsis", TraceCategories.Cursor)
-                    LocalCursor = PRCURS.Cur_PencilEllipsis
+                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilEllipsis", TraceCategories.Cursor)
+                    LocalCursor = PatternViewCursors.Cur_PencilEllipsis
                 Else
-                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                    LocalCursor = PRCURS.Cur_Pencil
+                    DOCL("EventView_FineTune_CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                    LocalCursor = PatternViewCursors.Cur_Pencil
                 End If
             End If
         End Sub
@@ -737,8 +737,8 @@ Namespace Controls
                     DOCL("EventView_Instrument_CursorHitTest: LocalCursor = Cursors.SizeAll", TraceCategories.Cursor)
                     LocalCursor = Cursors.SizeAll
                 Else
-                    DOCL("EventView_Instrument_CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                    LocalCursor = PRCURS.Cur_Pencil
+                    DOCL("EventView_Instrument_CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                    LocalCursor = PatternViewCursors.Cur_Pencil
                 End If
             End If
         End Sub

@@ -148,8 +148,8 @@ Namespace Controls
                         DOCL("CursorHitTest: LocalCursor = Cursors.SizeAll", TraceCategories.Cursor)
                         LocalCursor = Cursors.SizeAll
                     Else
-                        DOCL("CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_Pencil
+                        DOCL("CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_Pencil
                     End If
                 Else
                     Dim EventHit As EventObject = EventHitTest(Location)
@@ -162,12 +162,12 @@ Namespace Controls
                             DOCL("CursorHitTest: LocalCursor = Cursors.SizeAll", TraceCategories.Cursor)
                             LocalCursor = Cursors.SizeAll
                         Else
-                            DOCL("CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                            LocalCursor = PRCURS.Cur_Pencil
+                            DOCL("CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                            LocalCursor = PatternViewCursors.Cur_Pencil
                         End If
                     Else
-                        DOCL("CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_Pencil
+                        DOCL("CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_Pencil
                     End If
                 End If
             End If

@@ -677,8 +677,8 @@ Namespace Controls
                     Select Case ToolState
                         Case ToolStates.Pencil
                             If NoteEventHitTest(e.Location) IsNot Nothing Then
-                                Globals.DOCL("EventView_NoteRing_MouseMove: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                                LocalCursor = CType(PRCURS.Cur_Pencil, Cursor)
+                                Globals.DOCL("EventView_NoteRing_MouseMove: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                                LocalCursor = CType(PatternViewCursors.Cur_Pencil, Cursor)
                             Else
                                 Globals.DOCL("EventView_NoteRing_MouseMove: LocalCursor = Cursors.Default", TraceCategories.Cursor)
                                 LocalCursor = Cursors.Default

@@ -79,8 +79,8 @@ Namespace Controls
                         Case ToolStates.Pencil
                             Dim hover_note As NoteObject = NoteEventHitTest(e.Location)
                             If Not hover_note Is Nothing Then
-                                DOCL("EventView_NoteVolume_MouseMove: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                                LocalCursor = PRCURS.Cur_Pencil
+                                DOCL("EventView_NoteVolume_MouseMove: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                                LocalCursor = PatternViewCursors.Cur_Pencil
                             Else
                                 DOCL("EventView_NoteVolume_MouseMove: LocalCursor = Cursors.Default", TraceCategories.Cursor)
                                 LocalCursor = Cursors.Default
@@ -194,17 +194,17 @@ Namespace Controls
 
             Select Case GetModKeyState()
                 Case ModKeyStates.Ctrl
-                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PRCURS.Cur_PencilPlus", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_PencilPlus
+                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilPlus", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_PencilPlus
                 Case ModKeyStates.Shift
-                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PRCURS.Cur_PencilMinus", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_PencilMinus
+                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilMinus", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_PencilMinus
                 Case ModKeyStates.Alt
-                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PRCURS.Cur_PencilEllipsis", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_PencilEllipsis
+                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilEllipsis", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_PencilEllipsis
                 Case Else
-                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_Pencil
+                    DOCL("EventView_Pan_CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_Pencil
             End Select
         End Sub
 

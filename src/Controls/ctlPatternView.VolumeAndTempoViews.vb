@@ -46,17 +46,17 @@ Namespace Controls
             If MouseState = ctlPatternView.MouseStates.Normal Then
                 Select Case GetModKeyState()
                     Case ModKeyStates.Ctrl
-                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PRCURS.Cur_PencilPlus", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_PencilPlus
+                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilPlus", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_PencilPlus
                     Case ModKeyStates.Shift
-                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PRCURS.Cur_PencilMinus", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_PencilMinus
+                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilMinus", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_PencilMinus
                     Case ModKeyStates.Alt
-                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PRCURS.Cur_PencilEllipsis", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_PencilEllipsis
+                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilEllipsis", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_PencilEllipsis
                     Case Else
-                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_Pencil
+                        DOCL("EventView_SongVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_Pencil
                 End Select
             End If
         End Sub
@@ -601,17 +601,17 @@ Namespace Controls
             If MouseState = ctlPatternView.MouseStates.Normal Then
                 Select Case GetModKeyState()
                     Case ModKeyStates.Ctrl
-                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PRCURS.Cur_PencilPlus", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_PencilPlus
+                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilPlus", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_PencilPlus
                     Case ModKeyStates.Shift
-                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PRCURS.Cur_PencilMinus", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_PencilMinus
+                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilMinus", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_PencilMinus
                     Case ModKeyStates.Alt
-                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PRCURS.Cur_PencilEllipsis", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_PencilEllipsis
+                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilEllipsis", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_PencilEllipsis
                     Case Else
-                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                        LocalCursor = PRCURS.Cur_Pencil
+                        DOCL("EventView_Tempo_CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                        LocalCursor = PatternViewCursors.Cur_Pencil
                 End Select
             End If
         End Sub

@@ -69,17 +69,17 @@ Namespace Controls
             If Me.MouseState = MouseStates.Normal Then
                 Dim M As ModKeyStates = GetModKeyState()
                 If M = ModKeyStates.Ctrl Then
-                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PRCURS.Cur_PencilPlus", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_PencilPlus
+                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilPlus", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_PencilPlus
                 ElseIf M = ModKeyStates.Shift Then
-                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PRCURS.Cur_PencilMinus", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_PencilMinus
+                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilMinus", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_PencilMinus
                 ElseIf M = ModKeyStates.Alt Then
-                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PRCURS.Cur_PencilEllipsis", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_PencilEllipsis
+                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_PencilEllipsis", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_PencilEllipsis
                 Else
-                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PRCURS.Cur_Pencil", TraceCategories.Cursor)
-                    Me.LocalCursor = PRCURS.Cur_Pencil
+                    DOCL("EventView_ChannelVolume_CursorHitTest: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
+                    Me.LocalCursor = PatternViewCursors.Cur_Pencil
                 End If
             End If
         End Sub

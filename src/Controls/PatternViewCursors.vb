@@ -1,5 +1,5 @@
 Namespace Controls
-Public Structure PRCURS
+Public Structure PatternViewCursors
     ''' <summary>
     ''' Shared auto-properties are initialized from the resources when the structure's shared
     ''' members are first accessed. Every caller gets the same instances, so assigning one replaces
