@@ -678,7 +678,7 @@ Namespace Controls
                         Case ToolStates.Pencil
                             If NoteEventHitTest(e.Location) IsNot Nothing Then
                                 Globals.DOCL("EventView_NoteRing_MouseMove: LocalCursor = PatternViewCursors.Cur_Pencil", TraceCategories.Cursor)
-                                LocalCursor = CType(PatternViewCursors.Cur_Pencil, Cursor)
+                                LocalCursor = PatternViewCursors.Cur_Pencil
                             Else
                                 Globals.DOCL("EventView_NoteRing_MouseMove: LocalCursor = Cursors.Default", TraceCategories.Cursor)
                                 LocalCursor = Cursors.Default
