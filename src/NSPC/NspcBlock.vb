@@ -620,22 +620,22 @@ Namespace NSPC
                         ' A sequence is printed word by word until a 00FF word, which is followed
                         ' by a loop-target word and one closing word, or until a 0000 word (no loop).
                         While (True)
-                            Dim tpcv As UInt16 = SMME.Globals.MakeWord(Me.Data(i), Me.Data(i + 1))
+                            Dim SequenceWord As UInt16 = SMME.Globals.MakeWord(Me.Data(i), Me.Data(i + 1))
                             i += 2
-                            If tpcv = &HFF Then
+                            If SequenceWord = &HFF Then
                                 Dim LoopIndex2N = SMME.Globals.MakeWord(Me.Data(i), Me.Data(i + 1))
-                                sb.AppendLine(String.Format("{0},{1},", tpcv.ToString("X4"), LoopIndex2N.ToString("X4")))
+                                sb.AppendLine(String.Format("{0},{1},", SequenceWord.ToString("X4"), LoopIndex2N.ToString("X4")))
                                 i += 2
 
-                                tpcv = SMME.Globals.MakeWord(Me.Data(i), Me.Data(i + 1))
+                                SequenceWord = SMME.Globals.MakeWord(Me.Data(i), Me.Data(i + 1))
                                 i += 2
-                                sb.Append(String.Format("                     {0}", tpcv.ToString("X4")))
+                                sb.Append(String.Format("                     {0}", SequenceWord.ToString("X4")))
                                 Exit While
-                            ElseIf tpcv = 0 Then
-                                sb.Append(tpcv.ToString("X4"))
+                            ElseIf SequenceWord = 0 Then
+                                sb.Append(SequenceWord.ToString("X4"))
                                 Exit While
                             Else
-                                sb.AppendLine(String.Format("{0}", tpcv.ToString("X4")))
+                                sb.AppendLine(String.Format("{0}", SequenceWord.ToString("X4")))
                                 sb.Append("                     ")
                             End If
 
@@ -688,7 +688,7 @@ Namespace NSPC
                         Dim SheetLength As New Dictionary(Of UInt16, Integer)
 
                         For Each sheet In SheetStarts2N 'Find the length of the sheet - 1
-                            Dim HokeyLengthDeterminer As Integer = Integer.MaxValue
+                            Dim ShortestTrackTicks As Integer = Integer.MaxValue
                             For Each j In SeqLUT(sheet)
                                 If j = 0 Then Continue For
 
@@ -712,18 +712,18 @@ Namespace NSPC
                                         End If
                                         If Instruction >= 128 AndAlso Instruction <= 201 Then
                                             LoopCounter += LoopLength
-                                            If LoopCounter >= HokeyLengthDeterminer Then
+                                            If LoopCounter >= ShortestTrackTicks Then
                                                 Exit While
                                             End If
                                         End If
                                     End If
 
                                     If Instruction = 0 Then
-                                        If LoopCounter >= HokeyLengthDeterminer Then
+                                        If LoopCounter >= ShortestTrackTicks Then
                                             Exit While
                                         End If
 
-                                        HokeyLengthDeterminer = LoopCounter
+                                        ShortestTrackTicks = LoopCounter
                                         Exit While
                                     End If
 
@@ -731,8 +731,8 @@ Namespace NSPC
                                     If i >= Me.MapEntry.PayloadLength Then Exit While
                                 End While
                             Next
-                            If HokeyLengthDeterminer = Integer.MaxValue Then HokeyLengthDeterminer = -1
-                            SheetLength(sheet) = HokeyLengthDeterminer
+                            If ShortestTrackTicks = Integer.MaxValue Then ShortestTrackTicks = -1
+                            SheetLength(sheet) = ShortestTrackTicks
                         Next
 
                         '------------------------------------------------------------------------------------------------------------------
@@ -885,8 +885,8 @@ Namespace NSPC
                     Routines.Sort()
 
                     Dim iSubLength As New Dictionary(Of UInt16, Integer)
-                    For Each sra In Routines
-                        Dim srAddress = sra - Me.MapEntry.SpcAddress
+                    For Each SubroutineAddress In Routines
+                        Dim srAddress = SubroutineAddress - Me.MapEntry.SpcAddress
                         i = srAddress
 
 
@@ -927,24 +927,24 @@ Namespace NSPC
                                 Exit While
                             End If
                         End While
-                        Dim tlq As UInt16 = i - srAddress
-                        iSubLength.Add(sra, tlq)
+                        Dim SubroutineLength As UInt16 = i - srAddress
+                        iSubLength.Add(SubroutineAddress, SubroutineLength)
                     Next
 
 
-                    For Each sra In Routines
-                        Dim tll As UInt16 = iSubLength(sra)
-                        Dim sarad As UInt16 = sra - Me.MapEntry.SpcAddress
+                    For Each SubroutineAddress In Routines
+                        Dim SubroutineLength As UInt16 = iSubLength(SubroutineAddress)
+                        Dim SubroutineOffset As UInt16 = SubroutineAddress - Me.MapEntry.SpcAddress
 
-                        Dim submacdata(tll - 1) As Byte
-                        Buffer.BlockCopy(Me.Data, sarad, submacdata, 0, tll)
+                        Dim SubroutineBytes(SubroutineLength - 1) As Byte
+                        Buffer.BlockCopy(Me.Data, SubroutineOffset, SubroutineBytes, 0, SubroutineLength)
 
                         sb.AppendLine()
-                        sb.AppendLine(String.Format("; Subroutine ${0}", sra.ToString("X4")))
+                        sb.AppendLine(String.Format("; Subroutine ${0}", SubroutineAddress.ToString("X4")))
                         sb.AppendLine("{")
-                        Dim z = NspcGlobals.DisassembleNspcPattern(submacdata, -1).Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                        Dim z = NspcGlobals.DisassembleNspcPattern(SubroutineBytes, -1).Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                         If z.Length > 0 Then
-                            sb.Append(String.Format("{0}/${1:X4}    db ", Snes.SnesRom.LoROMToPJString(Me.MapEntry.RomBlockAddress, sarad), sra))
+                            sb.Append(String.Format("{0}/${1:X4}    db ", Snes.SnesRom.LoROMToPJString(Me.MapEntry.RomBlockAddress, SubroutineOffset), SubroutineAddress))
                             sb.AppendLine(z(0))
                         End If
                         For l = 1 To z.Length - 1
