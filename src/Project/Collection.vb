@@ -387,14 +387,14 @@ Public Class Collection
         ' The ring table is written before the volume table. Together they must fit in 24 bytes.
         Using m As New MemoryStream, bw As New BinaryWriter(m)
             NoteLengthTableBlock.MapEntry.FromCommonData = Me.IsCommon
-            NoteLengthTableBlock.MapEntry.SpcAddress = &H5800
+            NoteLengthTableBlock.MapEntry.SpcAddress = NSPC.SPCA_NoteLengthTable
             bw.Write(Me.NoteRingTable)
             bw.Write(Me.NoteVolumeTable)
             NoteLengthTableBlock.Data = m.ToArray
             NoteLengthTableBlock.MapEntry.PayloadLength = m.Length
         End Using
         If Not SkipSizeChecks Then
-            AssertFit("Note Length Table", NoteLengthTableBlock.MapEntry.PayloadLength, 24)
+            AssertFit("Note Length Table", NoteLengthTableBlock.MapEntry.PayloadLength, NSPC.MaxLength_NoteLengthTable)
         End If
 #End Region
 #Region "Write SampleDataBlock"
@@ -404,16 +404,16 @@ Public Class Collection
         Using m As New MemoryStream, bw As New BinaryWriter(m)
             SampleDataBlock.MapEntry.FromCommonData = Me.IsCommon
             If Me.IsCommon Then
-                SampleDataBlock.MapEntry.SpcAddress = &H6E00
+                SampleDataBlock.MapEntry.SpcAddress = NSPC.SPCA_CommonSampleData
             Else
-                SampleDataBlock.MapEntry.SpcAddress = &HB516
+                SampleDataBlock.MapEntry.SpcAddress = NSPC.SPCA_SampleData
             End If
             For i As Integer = 0 To SoundFiles.Length - 1
                 If SoundFiles(i).Creation <> ProjectItemCreationTypes.Deleted Then
                     ' The key is the sample's NSPC index and the value is the absolute SPC address
                     ' of its BRR data. Two sound files sharing an index make Add throw. The data so
                     ' far is checked first, as the address is a UInt16.
-                    If Not SkipSizeChecks Then AssertFit("Sample Data", m.Length, 19178)
+                    If Not SkipSizeChecks Then AssertFit("Sample Data", m.Length, NSPC.MaxLength_SampleData)
                     SampleOffsetMap.Add(SoundFiles(i).NspcIndex, SampleDataBlock.MapEntry.SpcAddress + m.Position)
                     bw.Write(SoundFiles(i).BrrData)
                 End If
@@ -426,7 +426,7 @@ Public Class Collection
             Next
             ' Checked before PayloadLength (a UInt16) takes the length.
             If Not SkipSizeChecks Then
-                AssertFit("Sample Data", m.Length, 19178)
+                AssertFit("Sample Data", m.Length, NSPC.MaxLength_SampleData)
             End If
             SampleDataBlock.Data = m.ToArray
             SampleDataBlock.MapEntry.PayloadLength = m.Length
@@ -441,9 +441,9 @@ Public Class Collection
         Using m As New MemoryStream, bw As New BinaryWriter(m)
             SampleTableBlock.MapEntry.FromCommonData = Me.IsCommon
             If IsCommon Then
-                SampleTableBlock.MapEntry.SpcAddress = &H6D00
+                SampleTableBlock.MapEntry.SpcAddress = NSPC.SPCA_CommonSampleTable
             Else
-                SampleTableBlock.MapEntry.SpcAddress = &H6D60
+                SampleTableBlock.MapEntry.SpcAddress = NSPC.SPCA_SampleTable
             End If
             Dim SoundFileMap As New Dictionary(Of Integer, SoundFile)
             Dim LastID As Integer = -1
@@ -513,7 +513,7 @@ Public Class Collection
             bw.Close()
         End Using
         If Not SkipSizeChecks Then
-            AssertFit("Sample Table", SampleTableBlock.MapEntry.PayloadLength, 64)
+            AssertFit("Sample Table", SampleTableBlock.MapEntry.PayloadLength, NSPC.MaxLength_SampleTable)
         End If
 #End Region
 #Region "Write InstrumentTableBlock"
@@ -524,9 +524,9 @@ Public Class Collection
         Using m As New MemoryStream, bw As New BinaryWriter(m)
             InstrumentTableBlock.MapEntry.FromCommonData = Me.IsCommon
             If Me.IsCommon Then
-                InstrumentTableBlock.MapEntry.SpcAddress = &H6C00
+                InstrumentTableBlock.MapEntry.SpcAddress = NSPC.SPCA_CommonInstrumentTable
             Else
-                InstrumentTableBlock.MapEntry.SpcAddress = &H6C90
+                InstrumentTableBlock.MapEntry.SpcAddress = NSPC.SPCA_InstrumentTable
             End If
             Dim InstrumentMap As New Dictionary(Of Integer, Instrument)
             Dim MaxID As Integer = -1
@@ -580,7 +580,7 @@ Public Class Collection
             bw.Close()
         End Using
         If Not SkipSizeChecks Then
-            AssertFit("Instrument Table", InstrumentTableBlock.MapEntry.PayloadLength, 90)
+            AssertFit("Instrument Table", InstrumentTableBlock.MapEntry.PayloadLength, NSPC.MaxLength_InstrumentTable)
         End If
 #End Region
 #Region "Write SongDataBlock"
@@ -590,9 +590,9 @@ Public Class Collection
         Using m As New MemoryStream, bw As New BinaryWriter(m)
             SongDataBlock.MapEntry.FromCommonData = Me.IsCommon
             If Me.IsCommon Then
-                SongDataBlock.MapEntry.SpcAddress = &H5820
+                SongDataBlock.MapEntry.SpcAddress = NSPC.SPCA_CommonSongData
             Else
-                SongDataBlock.MapEntry.SpcAddress = &H5828
+                SongDataBlock.MapEntry.SpcAddress = NSPC.SPCA_SongData
             End If
             ' The array has Songs.Length + 1 elements because VB array bounds are inclusive. Only
             ' the first Songs.Length are written out.
@@ -747,10 +747,9 @@ Public Class Collection
             SongDataBlock.MapEntry.PayloadLength = m.Length
             bw.Close()
         End Using
-        ' &H12FF is 4863, the same limit asserted below, so compression runs only when the raw
-        ' data would not fit. The compressed block replaces the raw one and is checked against the
-        ' same limit.
-        If SongDataBlock.MapEntry.PayloadLength > &H12FF Then
+        ' Compression runs only when the raw data would not fit the limit asserted below. The
+        ' compressed block replaces the raw one and is checked against the same limit.
+        If SongDataBlock.MapEntry.PayloadLength > NSPC.MaxLength_SongData Then
             If Not (Status Is Nothing) Then
                 Status("Compressing song data...")
             End If
@@ -760,7 +759,7 @@ Public Class Collection
             SongDataBlock = Comp.CompressedBlock
         End If
         If Not SkipSizeChecks Then
-            AssertFit("Song Data", SongDataBlock.MapEntry.PayloadLength, 4863)
+            AssertFit("Song Data", SongDataBlock.MapEntry.PayloadLength, NSPC.MaxLength_SongData)
         End If
 #End Region
         ' ROM order is SampleTableBlock, SampleDataBlock, InstrumentTableBlock, NoteLengthTableBlock, SongDataBlock, which differs from the
