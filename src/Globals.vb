@@ -962,6 +962,17 @@ Public Module Globals
         Return Result.ToString
     End Function
 
+    ''' <summary>
+    ''' Reads a box that ToNumbersOnly keeps to digits: empty text gives 0, and a number too large
+    ''' for UInt16 gives UInt16.MaxValue.
+    ''' </summary>
+    Public Function DigitsToUInt16(Text As String) As UInt16
+        Dim Result As UInt16
+        If UInt16.TryParse(Text, Result) Then Return Result
+        If Text.Length = 0 Then Return 0
+        Return UInt16.MaxValue
+    End Function
+
     <Extension(), Obsolete("Unused")> _
     Public Function SubArray(obj As String(), Length As Integer) As String()
         Dim arr(Length - 1) As String

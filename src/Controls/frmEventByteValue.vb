@@ -6,11 +6,7 @@ Public Class frmEventByteValue
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden), Browsable(False)> _
     Property Time() As UInt16
         Get
-            Dim Result As UInt16
-            If UInt16.TryParse(txtTime.Text, Result) Then Return Result
-            ' Digits only reach here, so a non-empty text is too large for UInt16.
-            If txtTime.Text.Length = 0 Then Return 0
-            Return UInt16.MaxValue
+            Return DigitsToUInt16(txtTime.Text)
         End Get
         Set(ByVal value As UInt16)
             txtTime.Text = value

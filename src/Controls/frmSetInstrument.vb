@@ -20,11 +20,7 @@ Public Class frmSetInstrument
      System.ComponentModel.Browsable(False)> _
     Public Property Time() As UShort
         Get
-            Dim Result As UInt16
-            If UInt16.TryParse(txtTime.Text, Result) Then Return Result
-            ' Digits only reach here, so a non-empty text is too large for UInt16.
-            If txtTime.Text.Length = 0 Then Return 0
-            Return UInt16.MaxValue
+            Return Globals.DigitsToUInt16(txtTime.Text)
         End Get
         Set(ByVal value As UShort)
             txtTime.Text = CStr(value)
