@@ -212,10 +212,7 @@ Public Class Compressor
             If BestArray Is Nothing Then Exit While
             Passes += 1
             SavingsDict.Add(BestArray, CalcSavings(BestArray))
-            SegmentsToCompress.Add(BestArray, VariableQuickTable(BestArray))
-            For Each Marker As UShort In VariableQuickTable(BestArray)
-                SegmentsToCompress2.Add(New Common.DataMarker(Marker, CUShort(BestArray.Length)))
-            Next
+            AddSegmentToCompress(BestArray)
             ReprepVQT(BestArray)
         End While
         Total = CalcTotalSavings()
@@ -230,13 +227,20 @@ Public Class Compressor
         Dim BestArray As Byte() = FindVQTBestSavings()
         If BestArray IsNot Nothing Then
             SegmentsToCompress = New Dictionary(Of Byte(), List(Of UShort))(Common.ByteArrayComparer.Default)
-            SegmentsToCompress.Add(BestArray, VariableQuickTable(BestArray))
             SegmentsToCompress2 = New List(Of Common.DataMarker)
-            For Each Marker As UShort In VariableQuickTable(BestArray)
-                SegmentsToCompress2.Add(New Common.DataMarker(Marker, CUShort(BestArray.Length)))
-            Next
+            AddSegmentToCompress(BestArray)
             ApplyCompression()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Records a chosen segment with its table of addresses, and a marker for each address.
+    ''' </summary>
+    Private Sub AddSegmentToCompress(BestArray As Byte())
+        SegmentsToCompress.Add(BestArray, VariableQuickTable(BestArray))
+        For Each Marker As UShort In VariableQuickTable(BestArray)
+            SegmentsToCompress2.Add(New Common.DataMarker(Marker, CUShort(BestArray.Length)))
+        Next
     End Sub
 
     Private Sub DumpSegments()
