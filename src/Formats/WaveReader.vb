@@ -20,18 +20,13 @@ Public Class WaveReader
     Private Sub New(Path As String)
         Me.Path = Path
         Me.FileStream = New FileStream(Path, FileMode.Open, FileAccess.Read)
+        Me.Reader = New BinaryReader(Me.FileStream)
+        ' ReadFile releases the file when it succeeds; a file it refuses is released here.
         Try
-            Me.Reader = New BinaryReader(Me.FileStream)
             ReadFile()
-        Finally
-            If Me.Reader IsNot Nothing Then
-                Me.Reader.Dispose()
-                Me.Reader = Nothing
-            End If
-            If Me.FileStream IsNot Nothing Then
-                Me.FileStream.Dispose()
-                Me.FileStream = Nothing
-            End If
+        Catch
+            Me.FileStream.Dispose()
+            Throw
         End Try
     End Sub
 
