@@ -91,6 +91,9 @@ Public Class PatternViewTests
             v.Reset(True)
             v.LoadPattern(Pat, True, Pat.Channel, True)
             Assert.Equal(4.0, v.ZoomLevel)
+            ' Loaded again with clearing and no Reset: the view shows the pattern's note once.
+            v.LoadPattern(Pat, True, Pat.Channel, True)
+            Assert.Single(v.Notes)
         Finally
             v.FindForm().Dispose()
         End Try

@@ -431,6 +431,13 @@ Public Class ProjectJobTests
             Assert.Single(c1.Songs(0).Sequence)
             Assert.True(c1.Instruments(0).SoundFile Is c1.SoundFiles(0))
             Assert.True(c1.TreeViewItem.Nodes("Songs").Nodes(0).Tag Is c1.Songs(0))
+            ' A project imported from an SPC has no base items: a revert keeps what it holds.
+            Dim Spc = IO.Path.Combine(TempDir(), "song.spc")
+            TreeView(f).ExportSpcFile(c1.Songs(0), Spc)
+            f.NewProjectFromSpc(Spc)
+            Dim Imported = f.Project.Collections(0)
+            Answering(Sub() Context(f, Imported.TreeViewItem, "miCollectionRevertToBaseROM"), "Yes")
+            Assert.Equal(2, Imported.Songs(0).Sheets(0).Patterns.Count)
         Finally
             Finish(f)
         End Try

@@ -955,7 +955,11 @@ Partial Public Class ctlPatternView
     ''' <remarks></remarks>
     Public Sub ClearPatternNew(Invalidate As Boolean, AdjustScrollbars As Boolean)
 
-        ' Only the ghost notes are cleared here.
+        ' Only the view's lists are emptied; the pattern keeps its notes and events.
+        Notes.Clear()
+        EventObjects.Clear()
+        SelectedNotes.Clear()
+        SelectedEvents.Clear()
         GhostNotes.Clear()
 
         'Adjust the scrollbars.

@@ -253,6 +253,7 @@ Public MustInherit Class ProjectItem
             Dim Pts() As String = Path.Split("\".ToCharArray)
             Dim Curr As ProjectItem = Me
             For Index As Int32 = 0 To Pts.Length - 1
+                If Curr Is Nothing Then Return Nothing
                 Curr = Curr.ChildByName(Pts(Index))
             Next
             Return Curr
@@ -367,7 +368,7 @@ Public MustInherit Class ProjectItem
             Dim I As ProjectItem = Me
             Do
                 If I Is Nothing Then Return Nothing
-                If I.FullItemPath = I.ParentItem.FullItemPath Then Return Nothing
+                If I.ParentItem IsNot Nothing AndAlso I.FullItemPath = I.ParentItem.FullItemPath Then Return Nothing
                 If I.ItemType = ProjectItemTypes.Collection Then Return DirectCast(I, Collection)
                 I = I.ParentItem
             Loop
@@ -878,13 +879,13 @@ Public MustInherit Class ProjectItem
     ''' own sheets.
     ''' </summary>
     Private Sub DeepCopyFromBaseItem()
-        ChildDict.Clear()
-
         Dim BaseItem As ProjectItem = FindBaseItem()
         If BaseItem Is Nothing Then
             DOCL("RevertToBaseRom(): couldn't find base item", TraceCategories.Project)
             Exit Sub
         End If
+
+        ChildDict.Clear()
 
         For Each BaseItm As ProjectItem In BaseItem.Children
             Dim NewChild As ProjectItem = GetDeepCopyOfBaseItem(BaseItm, Me)
